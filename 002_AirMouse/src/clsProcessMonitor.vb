@@ -151,7 +151,6 @@ Public Class clsProcessMonitor
     Private didSendInitAppList As Boolean
 
     Public useApplicationDir As String
-    Private DEBUG_MODE = True
     Public Event SendImage(ByVal theImage As Image, ByVal filename As String)
     Public Event SendData(ByVal command As String)
     Public Event sendFileToClient(ByVal byteData As Byte(), ByVal filename As String)
@@ -1418,29 +1417,6 @@ L1:
 
         End If
         currentAppName = lastAppTitle
-    End Sub
-
-    Public Function URLEncode(ByVal myURL As String) As String
-        Dim returnURL As String = myURL
-        Dim currentChar As Integer
-        Dim currentASCII As Integer
-        For currentChar = Len(returnURL) To 1 Step -1
-            currentASCII = Asc(Mid(returnURL, currentChar, 1))
-            Select Case currentASCII
-                Case 48 To 57, 65 To 90, 97 To 122
-                Case 32
-                    Mid(returnURL, currentChar, 1) = "+"
-                Case Else
-                    returnURL = Left(returnURL, currentChar - 1) & "%" & Hex(currentASCII) & Mid(returnURL, currentChar + 1)
-            End Select
-        Next
-        Return returnURL
-    End Function
-
-    Public Sub debugPrint(str As String)
-        If DEBUG_MODE Then
-            Console.WriteLine(str)
-        End If
     End Sub
 
     Public Sub doPoll(Optional excludeAppList As Boolean = False)

@@ -95,18 +95,5 @@ Partial Public Class frmMain
     ''' </summary>
     Public Delegate Sub PassThroughSendIconDelegate(ByVal appList As List(Of HashMap))
 
-    ''' <summary>
-    ''' Targets take two strings, an entry and its data, in that order.
-    ''' </summary>
-    Public Delegate Sub PassThroughDelegate(entry As String, data As String)
-
-    ''' <summary>
-    ''' Targets take three Single values plus an absolute flag, in this order.
-    ''' </summary>
-    Public Delegate Sub PassThroughProcessMoveDelegate(ByVal x As Single,
-                                                       ByVal y As Single,
-                                                       ByVal z As Single, absolute As Boolean)
-
-    Public Delegate Sub PassThroughProcessCommandDelegate(ByVal command As String)
 
 End Class
