@@ -38,139 +38,8 @@ Public Class SpotifyEventHandler
 End Class
 Public Class clsPowerpointInterface
 End Class
-' ===== BLOCK connection (issue 3) =====
-Public Class ClientObject
-    Public client As System.Net.Sockets.TcpClient
-End Class
-Public Class StateObject
-End Class
-Public Class Server
-    Public Event serverGotMessage(data As String)
-    Public Event connectionStatusChanged(isConnected As Boolean, message As String, clientObj As ClientObject)
-    Public Sub startServer(port As Integer)
-    End Sub
-    Public Function hasConnection() As Boolean
-        Return False
-    End Function
-    Public Sub sendStringToAllClients(s As String)
-    End Sub
-    Public Sub sendDataToAllClients(b As Byte())
-    End Sub
-    Public Sub disconnectClients()
-    End Sub
-End Class
-Public Class clsWebsocketServer
-    Public Event webSocketServerGotMessage(data As String)
-    Public Event webSocketConnectionStatusChanged(isConnected As Boolean, message As String)
-    Public Sub startServer(port As Integer)
-    End Sub
-    Public Function hasConnection() As Boolean
-        Return False
-    End Function
-    Public Sub sendStringToAllClients(s As String)
-    End Sub
-    Public Sub sendDataToAllClients(b As Byte())
-    End Sub
-    Public Sub disconnectClients()
-    End Sub
-End Class
-Partial Public Class frmMain
-    Private Sub myProcessCommand(command As String)
-    End Sub
-    Private Function getLocalIP() As System.Net.IPAddress
-        Return System.Net.IPAddress.Loopback
-    End Function
-    Private Sub startPublish()
-    End Sub
-End Class
 ' ===== BLOCK input (issue 4) =====
-Public Module WinAPIMod
-    Public Enum ErrorModes As UInteger
-        SEM_FAILCRITICALERRORS = 1
-    End Enum
-    Public Function SetErrorMode(m As ErrorModes) As ErrorModes
-        Return m
-    End Function
-    Public Function ShowCursor(b As Boolean) As Integer
-        Return 0
-    End Function
-    Public Sub EnsureCursorHidden(n As Integer)
-    End Sub
-    Public Function getCursorType() As Cursor
-        Return Cursors.Default
-    End Function
-    Public Function GetSystemParametersInfo(a As Integer, b As Integer, ByRef c As Integer, d As Integer) As Boolean
-        Return False
-    End Function
-    Public Function SendMessage(h As IntPtr, m As IntPtr, w As IntPtr, l As IntPtr) As IntPtr
-        Return IntPtr.Zero
-    End Function
-    Public Function FindWindow(a As String, b As String) As IntPtr
-        Return IntPtr.Zero
-    End Function
-    Public Function GetTopWindow(h As IntPtr) As IntPtr
-        Return IntPtr.Zero
-    End Function
-    Public Function OpenIcon(h As IntPtr) As Boolean
-        Return False
-    End Function
-    Public Function GetWindowTextLength(h As IntPtr) As Integer
-        Return 0
-    End Function
-End Module
-Public Class KeyboardController
-    Public Shared Function sendSpecialKey(k As String, f As String) As Boolean
-        Return False
-    End Function
-    Public Shared Sub sendFromattedKeys(k As String)
-    End Sub
-End Class
-Public Class MediaController
-    Public Shared Function isAppSupported(a As Object) As Boolean
-        Return False
-    End Function
-    Public Shared Function isMediaPlaying(a As Object) As Boolean
-        Return False
-    End Function
-    Public Shared Sub pauseMedia(a As Object)
-    End Sub
-    Public Shared Sub playMedia(a As Object)
-    End Sub
-End Class
-Partial Public Class frmMain
-    Private fakePointerHideDepth As Integer
-    Private realCursorHiddenForFakePointer As Boolean
-    Private Sub sendKey(code As Integer, key As String, modifiers As String)
-    End Sub
-    Private Sub postMouseEvent(e As Integer, flags As String)
-    End Sub
-    Private Sub postMouseEvent(e As Integer, x As Integer, y As Integer, data As Single, flags As String)
-    End Sub
-    Private Sub myProcessMove(x As Single, y As Single, z As Single, absolute As Boolean)
-    End Sub
-    Private Sub tabletCleanup()
-    End Sub
-    Private frmCursor As frmPointer = New frmPointer()
-End Class
 ' ===== BLOCK app (issue 5) =====
-Partial Public Class frmMain
-    Private Sub sendCurrentAppIconToClient(appName As String, appPath As String, hwnd As IntPtr)
-    End Sub
-    Private Sub showApplicationNotification(title As String, key As String, img As Image)
-    End Sub
-    Private Sub hideApplicationNotification()
-    End Sub
-End Class
-Partial Public Module Utils
-    Public Const SCRIPT_TAG As String = "$$SCRIPT$$"
-    Public Const SCRIPT_DISPLAY_TAG As String = "<Script>"
-    Public Function stringIsCode(s As String, ByRef code As String) As Boolean
-        Return False
-    End Function
-    Public Function runScript(code As String, showErrors As Boolean) As Boolean
-        Return False
-    End Function
-End Module
 ' ===== BLOCK files (issue 6) =====
 Partial Public Class frmMain
     Private Sub startClipboardMonitoring()
@@ -246,55 +115,6 @@ Partial Public Class frmMain
     End Sub
 End Class
 ' ===== BLOCK settings (issue 8) =====
-Partial Public Class frmMain
-    Private isLoaded As Boolean
-    Private globalX As Integer
-    Private globalY As Integer
-    Private updatingStartWithWindowsCheckbox As Boolean
-    Private Function PrevInstance() As Boolean
-        Return False
-    End Function
-    Private Sub reloadDefaultSettings(b As Boolean)
-    End Sub
-    Private Sub restoreWindow()
-    End Sub
-    Private Sub shutdown()
-    End Sub
-    Private Sub updateStatus(s As String, c As Color)
-    End Sub
-    Private Sub updateMouseMovementStatus()
-    End Sub
-    Private Sub checkForUpdateAuto()
-    End Sub
-    Private Sub checkForUpdate()
-    End Sub
-    Private Sub revokeReusableLinkClick()
-    End Sub
-End Class
-Public Class StringStringDictionary
-    Inherits Dictionary(Of String, String)
-    Public Function containsKey(k As String) As Boolean
-        Return MyBase.ContainsKey(k)
-    End Function
-End Class
-Public Class SerializationHelper
-    Public Shared Function deserializeJSONString(s As String, b As Boolean) As StringStringDictionary
-        Return Nothing
-    End Function
-End Class
-Public Class frmEmail
-    Inherits Form
-End Class
-Partial Public Class frmCapture
-    Inherits Form
-    Public lblFill As New Label
-End Class
-Public Class ServiceConnection
-    Public Shared Sub initServiceServer()
-    End Sub
-    Public Shared Sub exitService()
-    End Sub
-End Class
 ' ===== BLOCK sipsorcery (helper: SIPSorcery/cloud) =====
 Namespace Global.SIPSorcery.Net
     Public Class RTCPeerConnection
@@ -307,9 +127,6 @@ Namespace Global.SIPSorcery.Net
         WebRTC_String
     End Enum
 End Namespace
-Partial Public Class frmCapture
-    Public StPosX, StPosY, EnPosX, EnPosY As Integer
-End Class
 Partial Public Class DirectoryItem
     Public isDir As Boolean
 End Class

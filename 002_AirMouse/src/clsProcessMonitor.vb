@@ -58,7 +58,7 @@ Public Class clsProcessMonitor
     Private Const SC_RESTORE As Long = &HF120&
     Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hWnd As IntPtr, ByVal lpString As String, ByVal cch As IntPtr) As IntPtr
     Public Declare Function GetActiveWindow Lib "user32" () As IntPtr
-    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
     Private Declare Function GetWindowLong Lib "user32.dll" Alias "GetWindowLongA" (ByVal hWnd As IntPtr, ByVal nIndex As IntPtr) As IntPtr
 
     Private Declare Function IsWindowVisible Lib "user32" (ByVal HWND As IntPtr) As IntPtr
@@ -1228,7 +1228,12 @@ noChange:
         description = processInfo.fileDescription
         path = processInfo.fileName
         windowHandle = processInfo.mainWindowHandle
-        Return CStr(CInt(processInfo.mainWindowHandle))
+        If processInfo.ID = "" Then Return ""
+        Try
+            Return Process.GetProcessById(CInt(processInfo.ID)).ProcessName
+        Catch ex As Exception
+            Return ""
+        End Try
 
     End Function
 
