@@ -1,17 +1,4 @@
 ' TEMPORARY compile shim: each block is replaced by the real code of its owner, then deleted.
-' ===== BLOCK media (helper: media/COM) =====
-Namespace iTunesLib
-    Public Class iTunesApp
-    End Class
-End Namespace
-Public Class SpotifyLocalAPIClass
-End Class
-Public Class SpotifyMusicHandler
-End Class
-Public Class SpotifyEventHandler
-End Class
-Public Class clsPowerpointInterface
-End Class
 ' ===== BLOCK input (issue 4) =====
 ' ===== BLOCK app (issue 5) =====
 ' ===== BLOCK files (issue 6) =====

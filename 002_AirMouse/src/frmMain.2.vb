@@ -262,8 +262,8 @@ Partial Public Class frmMain
         End If
 
         If Not emulateMousePointer Then
-            If frmCursor.Visible Then
-                frmCursor.Hide()
+            If frmPointer.Visible Then
+                frmPointer.Hide()
             End If
             restoreRealCursorForFakePointer()
         End If
@@ -499,7 +499,7 @@ Partial Public Class frmMain
             UDPlistener.EndReceiveFrom(ar, senderRemote)
 
             Dim receiveBuf As Byte() = CType(ar.AsyncState, Byte())
-            Dim data As String = Encoding.ASCII.GetString(receiveBuf, 0, receiveBuf.Length)
+            Dim data As String = Encoding.ASCII.GetString(receiveBuf, 0, receiveBuf.Length).TrimEnd(Chr(0))
 
 
             If strLeft(data, 7) = "PINGUDP" Then
@@ -557,8 +557,8 @@ Partial Public Class frmMain
         If Not isConnected Then
 
             If emulateMousePointer Then
-                If frmCursor.Visible Then
-                    frmCursor.Hide()
+                If frmPointer.Visible Then
+                    frmPointer.Hide()
                 End If
                 restoreRealCursorForFakePointer()
             End If

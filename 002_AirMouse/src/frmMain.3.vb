@@ -229,7 +229,7 @@ Partial Public Class frmMain
         'let's check to see if the mouse pointer is out of date, if it is in fake mode hide it
         If dtpElapsed.TotalMilliseconds > 10000 Then
             If emulateMousePointer Then
-                If frmCursor.Visible Then frmCursor.Hide()
+                If frmPointer.Visible Then frmPointer.Hide()
                 restoreRealCursorForFakePointer()
             End If
 

@@ -273,8 +273,8 @@ Partial Public Class frmMain
         emulateMousePointer = False
         chkEmulateCursor.Checked = emulateMousePointer
 
-        If frmCursor.Visible Then
-            frmCursor.Hide()
+        If frmPointer.Visible Then
+            frmPointer.Hide()
         End If
 
         restoreRealCursorForFakePointer()
@@ -339,7 +339,7 @@ Partial Public Class frmMain
         AddHandler chkWRReusable.CheckedChanged, AddressOf reusableLinkCheckedChanged
         ' Handlers are added with no matching removal, and this one is a lambda. Calling
         ' initCloudSettingsUI twice would make each click run twice.
-        AddHandler btnWRRevoke.Click, Sub() revokeReusableLinkClick()
+        AddHandler btnWRRevoke.Click, Sub() RevokeWebRemoteAccess()
     End Sub
 
     Private Sub cloudAccountButtonClick(ByVal sender As Object, ByVal e As EventArgs)

@@ -1,0 +1,282 @@
+Imports System.Collections.Concurrent
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Security.Cryptography
+Imports System.Text
+Imports System.Threading
+
+' Every test starts its own AirMouse, and the WebSocket port is fixed: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts AirMouse.exe under Mono as its users run it: a fresh HOME holding a seeded user.config,
+''' the desktop stand-in's files in a temp folder, MONO_IOMAP=all and the caller's DISPLAY. Ready
+''' once its TCP port answers; killed on Dispose.
+''' </summary>
+Public Class AirMouseHarness
+    Implements IDisposable
+
+    Public Shared ReadOnly EOF As String = Chr(4)
+    Public Shared ReadOnly EOR As String = Chr(30)
+
+    ' CodeBase, not Location: the runner shadow-copies the test assembly.
+    Public Shared ReadOnly ExePath As String = If(Environment.GetEnvironmentVariable("AIRMOUSE_EXE"),
+        Path.GetFullPath(Path.Combine(Path.GetDirectoryName(New Uri(GetType(AirMouseHarness).Assembly.CodeBase).LocalPath), "..", "..", "..", "..", "src", "bin", "Debug", "net48", "AirMouse.exe")))
+
+    Public ReadOnly Port As Integer
+    Public ReadOnly TempDir As String
+    Public ReadOnly HomeDir As String
+    Public ReadOnly User32Log As String
+    Public ReadOnly DesktopFile As String
+    Public ReadOnly OutputFile As String
+    Private proc As Process
+
+    ''' <summary>settings: user settings by name, over the defaults below. desktop: the lines of
+    ''' AIRMOUSE_DESKTOP ("handle,pid,title", foreground first).</summary>
+    Public Sub New(Optional settings As IDictionary(Of String, String) = Nothing, Optional desktop As String = "")
+        If Not File.Exists(ExePath) Then Throw New FileNotFoundException("AirMouse.exe not built", ExePath)
+        Port = freePortPair()
+        TempDir = Path.Combine(Path.GetTempPath(), "airmouse-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        HomeDir = Path.Combine(TempDir, "home")
+        User32Log = Path.Combine(TempDir, "user32.log")
+        DesktopFile = Path.Combine(TempDir, "desktop.txt")
+        OutputFile = Path.Combine(TempDir, "out.log")
+        Directory.CreateDirectory(HomeDir)
+        File.WriteAllText(DesktopFile, desktop)
+
+        Dim values As New Dictionary(Of String, String) From {
+            {"EmailAddress", "phone@example.com"}, {"ServerPort", Port.ToString()}, {"Pass", ""},
+            {"BonjourEnabled", "False"}, {"UseIP", "0"},
+            {"PointerSpeed", "5"}, {"PointerAcceleration", "5"}, {"ScrollYSpeed", "5"}, {"ScrollXSpeed", "5"},
+            {"PointerSpeedAirX", "5"}, {"PointerSpeedAirY", "5"}, {"PointerAccelerationAir", "5"}}
+        If settings IsNot Nothing Then
+            For Each kv In settings
+                values(kv.Key) = kv.Value
+            Next
+        End If
+        writeUserConfig(values)
+
+        Dim info As New ProcessStartInfo("/bin/sh", "-c ""exec mono AirMouse.exe > '" & OutputFile & "' 2>&1""")
+        info.UseShellExecute = False
+        info.WorkingDirectory = Path.GetDirectoryName(ExePath)
+        info.EnvironmentVariables("HOME") = HomeDir
+        info.EnvironmentVariables.Remove("XDG_DATA_HOME")
+        info.EnvironmentVariables.Remove("XDG_CONFIG_HOME")
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("AIRMOUSE_USER32_LOG") = User32Log
+        info.EnvironmentVariables("AIRMOUSE_DESKTOP") = DesktopFile
+        proc = Process.Start(info)
+
+        Dim sw = Stopwatch.StartNew()
+        Do
+            If proc.HasExited Then Throw New Exception("AirMouse exited: " & Output())
+            Try
+                Using c As New TcpClient()
+                    c.Connect(IPAddress.Loopback, Port)
+                End Using
+                Exit Do
+            Catch ex As SocketException
+                If sw.ElapsedMilliseconds > 60000 Then Throw New TimeoutException("AirMouse did not listen: " & Output())
+                Thread.Sleep(250)
+            End Try
+        Loop
+    End Sub
+
+    ''' <summary>Where Mono's LocalFileSettingsProvider keeps AirMouse's user settings under HOME.</summary>
+    Public ReadOnly Property UserConfigPath As String
+        Get
+            Dim hash As String
+            Using sha As SHA1 = SHA1.Create()
+                hash = BitConverter.ToString(sha.ComputeHash(Encoding.UTF8.GetBytes("file://" & ExePath))).Replace("-", "").ToLower()
+            End Using
+            Return Path.Combine(HomeDir, ".local", "share", "AirMouse", "AirMouse.exe_Url_" & hash, "user.config")
+        End Get
+    End Property
+
+    Private Sub writeUserConfig(values As Dictionary(Of String, String))
+        Dim sb As New StringBuilder()
+        sb.AppendLine("<?xml version=""1.0"" encoding=""utf-8""?>")
+        sb.AppendLine("<configuration><configSections><sectionGroup name=""userSettings"" type=""System.Configuration.UserSettingsGroup, System, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089"">")
+        sb.AppendLine("<section name=""AirMouse.My.MySettings"" type=""System.Configuration.ClientSettingsSection, System, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089"" requirePermission=""false"" />")
+        sb.AppendLine("</sectionGroup></configSections><userSettings><AirMouse.My.MySettings>")
+        For Each kv In values
+            sb.AppendLine("<setting name=""" & kv.Key & """ serializeAs=""String""><value>" & System.Security.SecurityElement.Escape(kv.Value) & "</value></setting>")
+        Next
+        sb.AppendLine("</AirMouse.My.MySettings></userSettings></configuration>")
+        Directory.CreateDirectory(Path.GetDirectoryName(UserConfigPath))
+        File.WriteAllText(UserConfigPath, sb.ToString())
+    End Sub
+
+    ''' <summary>A TCP port whose port + 1 is free for UDP too.</summary>
+    Private Shared Function freePortPair() As Integer
+        Do
+            Dim l As New TcpListener(IPAddress.Any, 0)
+            l.Start()
+            Dim p As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+            Try
+                Using u As New UdpClient(p + 1)
+                End Using
+                Return p
+            Catch ex As SocketException
+            End Try
+        Loop
+    End Function
+
+    ''' <summary>What the program printed so far (stdout and stderr).</summary>
+    Public Function Output() As String
+        Try
+            Using s As New FileStream(OutputFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), r As New StreamReader(s)
+                Return r.ReadToEnd()
+            End Using
+        Catch ex As IOException
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>The lines the desktop stand-in has logged so far.</summary>
+    Public Function User32Lines() As String()
+        If Not File.Exists(User32Log) Then Return New String() {}
+        Using s As New FileStream(User32Log, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), r As New StreamReader(s)
+            Return r.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        End Using
+    End Function
+
+    ''' <summary>Waits until a logged line contains text; returns that line, or Nothing.</summary>
+    Public Function WaitForUser32(text As String, Optional timeoutMs As Integer = 10000) As String
+        Dim sw = Stopwatch.StartNew()
+        Do
+            Dim hit = User32Lines().FirstOrDefault(Function(l) l.Contains(text))
+            If hit IsNot Nothing OrElse sw.ElapsedMilliseconds > timeoutMs Then Return hit
+            Thread.Sleep(100)
+        Loop
+    End Function
+
+    ''' <summary>A phone on TCP that has sent CONNECT and got CONNECTED YES.</summary>
+    Public Function ConnectPhone(Optional pass As String = "") As PhoneClient
+        Dim phone = PhoneClient.Tcp(Port)
+        phone.Send("CONNECT", pass, "5")
+        Dim reply = phone.WaitFor("CONNECTED")
+        If reply Is Nothing OrElse reply(1) <> "YES" Then Throw New Exception("not connected: " & If(reply Is Nothing, "no reply", String.Join("|", reply)))
+        Return phone
+    End Function
+
+    ''' <summary>Sends a datagram to port + 1, again every 500 ms, until a reply comes; Nothing on
+    ''' timeout (timeout 0: sent once).</summary>
+    Public Function Udp(text As String, Optional timeoutMs As Integer = 10000) As String
+        Using u As New UdpClient()
+            u.Client.ReceiveTimeout = 500
+            Dim data = Encoding.ASCII.GetBytes(text)
+            Dim sw = Stopwatch.StartNew()
+            Do
+                u.Send(data, data.Length, "127.0.0.1", Port + 1)
+                Try
+                    Dim from As New IPEndPoint(IPAddress.Any, 0)
+                    Return Encoding.ASCII.GetString(u.Receive(from))
+                Catch ex As SocketException
+                End Try
+            Loop While sw.ElapsedMilliseconds < timeoutMs
+        End Using
+        Return Nothing
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            If Not proc.HasExited Then proc.Kill()
+            proc.WaitForExit(10000)
+        Catch ex As Exception
+        End Try
+        Try
+            Directory.Delete(TempDir, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' A phone: sends messages (fields joined by Chr(30), ended by Chr(4)) and queues the messages it
+''' receives (split on Chr(4)), by TCP or WebSocket.
+''' </summary>
+Public Class PhoneClient
+    Implements IDisposable
+
+    Private tcpClient As TcpClient
+    Private ws As WebSocketSharp.WebSocket
+    Private ReadOnly received As New BlockingCollection(Of String)
+    Private pending As String = ""
+
+    Public Shared Function Tcp(port As Integer) As PhoneClient
+        Dim p As New PhoneClient()
+        p.tcpClient = New TcpClient()
+        p.tcpClient.Connect(IPAddress.Loopback, port)
+        Dim reader As New Thread(AddressOf p.readTcp)
+        reader.IsBackground = True
+        reader.Start()
+        Return p
+    End Function
+
+    Public Shared Function WebSocket(Optional port As Integer = 9097) As PhoneClient
+        Dim p As New PhoneClient()
+        p.ws = New WebSocketSharp.WebSocket("ws://127.0.0.1:" & port & "/")
+        AddHandler p.ws.OnMessage, Sub(s, e) p.add(If(e.IsText, e.Data, Encoding.UTF8.GetString(e.RawData)))
+        p.ws.Connect()
+        If p.ws.ReadyState <> WebSocketSharp.WebSocketState.Open Then Throw New Exception("WebSocket did not open")
+        Return p
+    End Function
+
+    Private Sub readTcp()
+        Dim decoder = Encoding.UTF8.GetDecoder()
+        Dim buf(65535) As Byte
+        Try
+            Dim stream = tcpClient.GetStream()
+            Do
+                Dim n = stream.Read(buf, 0, buf.Length)
+                If n <= 0 Then Exit Do
+                Dim chars(decoder.GetCharCount(buf, 0, n) - 1) As Char
+                decoder.GetChars(buf, 0, n, chars, 0)
+                add(New String(chars))
+            Loop
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Sub add(text As String)
+        SyncLock received
+            Dim parts = (pending & text).Split(AirMouseHarness.EOF(0))
+            For i = 0 To parts.Length - 2
+                received.Add(parts(i))
+            Next
+            pending = parts(parts.Length - 1)
+        End SyncLock
+    End Sub
+
+    Public Sub Send(ParamArray fields() As String)
+        SendRaw(String.Join(AirMouseHarness.EOR, fields) & AirMouseHarness.EOF)
+    End Sub
+
+    ''' <summary>Sends text as it is, in one write (one frame on a WebSocket).</summary>
+    Public Sub SendRaw(text As String)
+        If ws IsNot Nothing Then
+            ws.Send(text)
+        Else
+            Dim data = Encoding.UTF8.GetBytes(text)
+            tcpClient.GetStream().Write(data, 0, data.Length)
+        End If
+    End Sub
+
+    ''' <summary>Drops received messages until one starts with name and returns its fields (split on
+    ''' Chr(30)); Nothing when none comes within the timeout.</summary>
+    Public Function WaitFor(name As String, Optional timeoutMs As Integer = 10000) As String()
+        Dim sw = Stopwatch.StartNew()
+        Dim message As String = Nothing
+        While received.TryTake(message, Math.Max(0, timeoutMs - CInt(sw.ElapsedMilliseconds)))
+            If message.StartsWith(name) Then Return message.Split(AirMouseHarness.EOR(0))
+        End While
+        Return Nothing
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If ws IsNot Nothing Then ws.Close()
+        If tcpClient IsNot Nothing Then tcpClient.Close()
+    End Sub
+End Class
