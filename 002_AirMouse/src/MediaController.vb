@@ -9,7 +9,7 @@ Public Class MediaController
         Dim media As clsMediaInterface = frmMain.mediaInterface
         If media Is Nothing Then Return False
         media.checkMediaAppRunning()
-        Select Case media.getManagedMediaProgram()
+        Select Case CType(media.getManagedMediaProgram(), clsMediaInterface.MEDIA_PROGRAM_TYPE)
             Case clsMediaInterface.MEDIA_PROGRAM_TYPE.MEDIA_TYPE_ITUNES
                 Return LCase(appName) = "itunes"
             Case clsMediaInterface.MEDIA_PROGRAM_TYPE.MEDIA_TYPE_SPOTIFY

@@ -70,8 +70,11 @@ Public Class Server
         SyncLock clients
             clients.Remove(clientObj)
         End SyncLock
-        clientObj.client.Close()
-        raise(Sub() RaiseEvent connectionStatusChanged(False, "Disconnected", clientObj))
+        ' Closed only after the handlers ran: the one for its connect reads its remote address.
+        raise(Sub()
+                  RaiseEvent connectionStatusChanged(False, "Disconnected", clientObj)
+                  clientObj.client.Close()
+              End Sub)
     End Sub
 
     Private Sub raise(e As Action)
@@ -99,7 +102,6 @@ Public Class Server
                     clientObj.client.GetStream().Write(b, 0, b.Length)
                 Catch ex As Exception
                     ' Its reader notices the broken connection and removes it.
-                    clientObj.client.Close()
                 End Try
             Next
         End SyncLock
@@ -107,12 +109,12 @@ Public Class Server
 
     Public Sub disconnectClients()
         SyncLock clients
+            ' Each reader then sees the end and removes its client.
             For Each clientObj In clients
                 Try
                     clientObj.client.Client.Shutdown(SocketShutdown.Both)
                 Catch ex As Exception
                 End Try
-                clientObj.client.Close()
             Next
         End SyncLock
     End Sub

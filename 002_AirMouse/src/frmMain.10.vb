@@ -113,13 +113,17 @@ Partial Public Class frmMain
         Dim answer As StringStringDictionary = HTTPSendWithJSONResponse(SERVER_APP_URL, "MOD=CHECK_UPDATE&OSTypeID=1")
         Dim current As New Version(lblVersion.Text)
         Dim latest As Version = Nothing
+        Dim message As String
         If answer Is Nothing OrElse Not answer.ContainsKey("Version") OrElse Not Version.TryParse(answer("Version"), latest) Then
-            If Not onlyNewer Then MsgBox("The update server could not be reached. Please try again later.", MsgBoxStyle.Exclamation, "Check For Updates")
+            message = "The update server could not be reached. Please try again later."
         ElseIf latest > current Then
-            MsgBox("Version " & latest.ToString() & " is available. This is version " & current.ToString() & ".", MsgBoxStyle.Information, "Check For Updates")
-        ElseIf Not onlyNewer Then
-            MsgBox("This is the latest version (" & current.ToString() & ").", MsgBoxStyle.Information, "Check For Updates")
+            message = "Version " & latest.ToString() & " is available. This is version " & current.ToString() & "."
+            onlyNewer = False ' a newer version is always reported
+        Else
+            message = "This is the latest version (" & current.ToString() & ")."
         End If
+        debugPrint("Update check: " & message)
+        If Not onlyNewer Then MsgBox(message, MsgBoxStyle.Information, "Check For Updates")
     End Sub
 
     Private Sub CheckForUpdatesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CheckForUpdatesToolStripMenuItem.Click

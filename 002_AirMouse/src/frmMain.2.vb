@@ -415,6 +415,11 @@ Partial Public Class frmMain
 
         If Not isConnected Then
             stopApplicationPolling(False)
+            ' That stops the polling timer, which would notice the phone gone; so it is noticed here.
+            If currentHasConnections And Not hasConnections() Then
+                currentHasConnections = False
+                didDisconnect()
+            End If
 
         Else
             Dim remoteIpEndPoint As IPEndPoint = CType(clientObj.client.Client.RemoteEndPoint, IPEndPoint)

@@ -325,7 +325,9 @@ Partial Public Class frmMain
                     End If
                 Next
 
-                newImage.Save(imageFileSavePath, Imaging.ImageFormat.Jpeg)
+                Using imageFile As FileStream = File.Create(imageFileSavePath)
+                    newImage.Save(imageFile, Imaging.ImageFormat.Jpeg)
+                End Using
                 notifyDidReceiveFile(baseFileName, "Saved image to downloads folder")
 
                 Process.Start(downloadsFolder)

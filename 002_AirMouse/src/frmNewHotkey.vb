@@ -96,13 +96,13 @@ Public Class frmNewHotkey
         If ok Then
             canceled = False
             ' Hidden rather than closed so the caller can still read the chosen values.
-            Hide()
+            DialogResult = DialogResult.OK
         End If
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         canceled = True
-        Hide()
+        DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub saveHotKey()

@@ -11,7 +11,7 @@ Imports System.Threading
 ''' <summary>
 ''' Starts AirMouse.exe under Mono as its users run it: a fresh HOME holding a seeded user.config,
 ''' the desktop stand-in's files in a temp folder, MONO_IOMAP=all and the caller's DISPLAY. Ready
-''' once its TCP port answers; killed on Dispose.
+''' once its TCP port listens; killed on Dispose.
 ''' </summary>
 Public Class AirMouseHarness
     Implements IDisposable
@@ -23,6 +23,9 @@ Public Class AirMouseHarness
     Public Shared ReadOnly ExePath As String = If(Environment.GetEnvironmentVariable("AIRMOUSE_EXE"),
         Path.GetFullPath(Path.Combine(Path.GetDirectoryName(New Uri(GetType(AirMouseHarness).Assembly.CodeBase).LocalPath), "..", "..", "..", "..", "src", "bin", "Debug", "net48", "AirMouse.exe")))
 
+    ''' <summary>The stand-in server's certificate (stubs/StandInServer/start.sh makes it).</summary>
+    Public Shared ReadOnly StandInCert As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(New Uri(GetType(AirMouseHarness).Assembly.CodeBase).LocalPath), "..", "..", "..", "..", "..", "stubs", "StandInServer", "run", "localhost.crt"))
+
     Public ReadOnly Port As Integer
     Public ReadOnly TempDir As String
     Public ReadOnly HomeDir As String
@@ -32,8 +35,10 @@ Public Class AirMouseHarness
     Private proc As Process
 
     ''' <summary>settings: user settings by name, over the defaults below. desktop: the lines of
-    ''' AIRMOUSE_DESKTOP ("handle,pid,title", foreground first).</summary>
-    Public Sub New(Optional settings As IDictionary(Of String, String) = Nothing, Optional desktop As String = "")
+    ''' AIRMOUSE_DESKTOP ("handle,pid,title", foreground first). env: more environment variables
+    ''' (e.g. the stand-in players' ports). standIn: the stand-in server's certificate is trusted in
+    ''' the fresh HOME, and an xdg-open first on PATH fetches the page it is given, as a browser would.</summary>
+    Public Sub New(Optional settings As IDictionary(Of String, String) = Nothing, Optional desktop As String = "", Optional env As IDictionary(Of String, String) = Nothing, Optional standIn As Boolean = False)
         If Not File.Exists(ExePath) Then Throw New FileNotFoundException("AirMouse.exe not built", ExePath)
         Port = freePortPair()
         TempDir = Path.Combine(Path.GetTempPath(), "airmouse-" & Guid.NewGuid().ToString("N").Substring(0, 8))
@@ -65,22 +70,45 @@ Public Class AirMouseHarness
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("AIRMOUSE_USER32_LOG") = User32Log
         info.EnvironmentVariables("AIRMOUSE_DESKTOP") = DesktopFile
+        If standIn Then
+            Dim sync As New ProcessStartInfo("cert-sync", "--quiet --user '" & StandInCert & "'")
+            sync.UseShellExecute = False
+            sync.EnvironmentVariables("HOME") = HomeDir
+            Process.Start(sync).WaitForExit()
+            Dim opener = Path.Combine(TempDir, "bin", "xdg-open")
+            Directory.CreateDirectory(Path.GetDirectoryName(opener))
+            File.WriteAllText(opener, "#!/bin/sh" & vbLf & "exec curl -s -o /dev/null --cacert '" & StandInCert & "' ""$1""" & vbLf)
+            Process.Start("chmod", "+x '" & opener & "'").WaitForExit()
+            info.EnvironmentVariables("PATH") = Path.GetDirectoryName(opener) & ":" & info.EnvironmentVariables("PATH")
+        End If
+        If env IsNot Nothing Then
+            For Each kv In env
+                info.EnvironmentVariables(kv.Key) = kv.Value
+            Next
+        End If
         proc = Process.Start(info)
 
         Dim sw = Stopwatch.StartNew()
-        Do
+        While Not listening()
             If proc.HasExited Then Throw New Exception("AirMouse exited: " & Output())
-            Try
-                Using c As New TcpClient()
-                    c.Connect(IPAddress.Loopback, Port)
-                End Using
-                Exit Do
-            Catch ex As SocketException
-                If sw.ElapsedMilliseconds > 60000 Then Throw New TimeoutException("AirMouse did not listen: " & Output())
-                Thread.Sleep(250)
-            End Try
-        Loop
+            If sw.ElapsedMilliseconds > 60000 Then Throw New TimeoutException("AirMouse did not listen: " & Output())
+            Thread.Sleep(250)
+        End While
     End Sub
+
+    ''' <summary>Whether the TCP port is in LISTEN state, read from /proc so that no probe connection
+    ''' reaches the program (its close would count as a phone's disconnect).</summary>
+    Private Function listening() As Boolean
+        Dim local As String = ":" & Port.ToString("X4")
+        For Each table In {"/proc/net/tcp", "/proc/net/tcp6"}
+            If Not File.Exists(table) Then Continue For
+            For Each line In File.ReadAllLines(table).Skip(1)
+                Dim cols = line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                If cols(1).EndsWith(local) AndAlso cols(3) = "0A" Then Return True
+            Next
+        Next
+        Return False
+    End Function
 
     ''' <summary>Where Mono's LocalFileSettingsProvider keeps AirMouse's user settings under HOME.</summary>
     Public ReadOnly Property UserConfigPath As String

@@ -64,7 +64,7 @@ Public Class ConnectionTests
     Public Sub UdpPingAnsweredAndDatagramRunsAsCommand()
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             Assert.Equal("GOTPINGUDP", am.Udp("PINGUDP"))
-            am.Udp("KEY" & Chr(30) & "c" & Chr(30), 0)
+            am.Udp("KEY" & Chr(30) & "c", 0)
             Assert.NotNull(am.WaitForUser32("keybd_event 67 "))
         End Using
     End Sub

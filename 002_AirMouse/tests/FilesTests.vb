@@ -15,6 +15,9 @@ Public Class FilesTests
     Private Shared ReadOnly EOU As Char = Chr(31)
     Private Shared ReadOnly EOG As Char = Chr(29)
 
+    ' One for the whole run: Mono answers clipboard requests on the thread that first used it.
+    Private Shared ReadOnly desktopClipboard As New Lazy(Of ClipboardOwner)
+
     ' Folders a test makes before AirMouse starts; deleted after each test.
     Private ReadOnly scratch As String = Path.Combine(Path.GetTempPath(), "airmouse-files-" & Guid.NewGuid().ToString("N").Substring(0, 8))
 
@@ -143,7 +146,8 @@ Public Class FilesTests
     ''' <summary>What the clipboard held at connect is not sent; a later copy is.</summary>
     <Fact>
     Public Sub ClipboardChangeReachesPhone()
-        Using desktopApp As New ClipboardOwner(), am As New AirMouseHarness()
+        Dim desktopApp = desktopClipboard.Value
+        Using am As New AirMouseHarness()
             desktopApp.SetText("before connecting")
             Using phone = am.ConnectPhone()
                 ' The first poll after connect takes the clipboard as seen.
@@ -158,7 +162,8 @@ Public Class FilesTests
     ''' program; the clipboard ends empty.</summary>
     <Fact>
     Public Sub TextAndImagePastedThroughClipboard()
-        Using desktopApp As New ClipboardOwner(), am As New AirMouseHarness(), phone = am.ConnectPhone()
+        Dim desktopApp = desktopClipboard.Value
+        Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             desktopApp.SetText("held before")
             phone.Send("TEXT", "hello")
             Assert.NotNull(am.WaitForUser32("keybd_event 86 "))
@@ -243,24 +248,21 @@ Public Class FilesTests
     End Sub
 
     ''' <summary>
-    ''' A desktop program owning the X clipboard: its own thread's message loop answers AirMouse's
-    ''' reads of what it set.
+    ''' A desktop program owning the X clipboard: its own thread's message loop, running for the
+    ''' rest of the test run, answers AirMouse's reads of what it set.
     ''' </summary>
     Private Class ClipboardOwner
-        Implements IDisposable
 
         Private ReadOnly loopControl As Control
         Private ReadOnly ready As New ManualResetEvent(False)
-        Private context As ApplicationContext
 
         Public Sub New()
             Dim created As Control = Nothing
             Dim t As New Thread(Sub()
                                     created = New Control()
                                     Dim h = created.Handle
-                                    context = New ApplicationContext()
                                     ready.Set()
-                                    Application.Run(context)
+                                    Application.Run()
                                 End Sub)
             t.IsBackground = True
             t.SetApartmentState(ApartmentState.STA)
@@ -276,10 +278,6 @@ Public Class FilesTests
         Public Function GetText() As String
             Return CStr(loopControl.Invoke(Function() Clipboard.GetText()))
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            loopControl.Invoke(Sub() context.ExitThread())
-        End Sub
     End Class
 
 End Class

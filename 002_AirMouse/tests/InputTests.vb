@@ -92,6 +92,8 @@ Public Class InputTests
     Public Sub DisconnectReleasesHeldButton()
         Using am As New AirMouseHarness()
             Using phone = am.ConnectPhone()
+                ' After a keep-alive the connection has been seen by the polling.
+                Assert.NotNull(phone.WaitFor("1"))
                 phone.Send("CLICK", "left", "down", "1")
                 Assert.Equal({"2 0 0 0 0"}, waitForCalls(am, "mouse_event", 1))
             End Using

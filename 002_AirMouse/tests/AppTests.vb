@@ -1,0 +1,188 @@
+Imports System.Threading
+
+''' <summary>
+''' The front application, its key map, hotkeys and scripts, and browser navigation (JOBS 5, 6,
+''' 12): a real process (sleep) is the desktop stand-in's foreground window, ProgramKeys holds its
+''' map, and the keys reach the stand-in's log.
+''' </summary>
+Public Class AppTests
+
+    Private Const EOU As String = ChrW(31)
+    Private Const SCRIPT_TAG As String = "$$SCRIPT$$"
+
+    ''' <summary>Settings as serializeHashtable writes them: one Program per entry, KEY first.</summary>
+    Private Shared Function table(ParamArray programs As String()()) As String
+        Dim xml = "<?xml version=""1.0""?><ProgramKeys>"
+        For Each fields In programs
+            xml &= "<Program>"
+            For i = 0 To fields.Length - 1 Step 2
+                xml &= "<" & fields(i) & ">" & Security.SecurityElement.Escape(fields(i + 1)) & "</" & fields(i) & ">"
+            Next
+            xml &= "</Program>"
+        Next
+        Return xml & "</ProgramKeys>"
+    End Function
+
+    ''' <summary>Runs the test with sleep as the foreground window (handle 1001).</summary>
+    Private Shared Sub withFrontApp(settings As Dictionary(Of String, String), test As Action(Of AirMouseHarness, PhoneClient, Process))
+        Using app = Process.Start(New ProcessStartInfo("sleep", "600") With {.UseShellExecute = False})
+            Try
+                Using am As New AirMouseHarness(settings, "1001," & app.Id & ",Player"), phone = am.ConnectPhone()
+                    test(am, phone, app)
+                End Using
+            Finally
+                app.Kill()
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Function keys(am As AirMouseHarness) As String()
+        Return am.User32Lines().Where(Function(l) l.StartsWith("keybd_event ")).Select(Function(l) l.Substring(12)).ToArray()
+    End Function
+
+    ''' <summary>Waits until count key events are logged, then returns them.</summary>
+    Private Shared Function waitForKeys(am As AirMouseHarness, count As Integer) As String()
+        Dim sw = Stopwatch.StartNew()
+        While keys(am).Length < count AndAlso sw.ElapsedMilliseconds < 20000
+            Thread.Sleep(100)
+        End While
+        Return keys(am)
+    End Function
+
+    ''' <summary>A media map: on connect the phone gets SWITCHMODE MEDIA for the front program, its
+    ''' icon and custom key names; PROGRAMKEY sends the mapped key; PROGRAMLIST lists the map.</summary>
+    <Fact>
+    Public Sub FrontAppSendsModeIconAndItsMapDrivesProgramKeys()
+        Dim map As New Dictionary(Of String, String) From {{"ProgramKeys", table(
+            {"KEY", "sleep", "TYPE", "MEDIA", "PLAYPAUSE", "Space", "MEDIACUSTOMKEYNAME1", "Shuffle", "PATH", "/usr/bin/sleep", "DESCRIPTION", "Player"})}}
+        withFrontApp(map, Sub(am, phone, app)
+                              Dim mode = phone.WaitFor("SWITCHMODE")
+                              Assert.Equal({"MEDIA", "sleep", app.Id.ToString()}, {mode(1), mode(3), mode(4)})
+                              Dim icon = phone.WaitFor("APPICON" & AirMouseHarness.EOR & "sleep" & EOU)(1).Split(EOU(0))
+                              Assert.Equal("/usr/bin/sleep", icon(1))
+                              Assert.NotEmpty(Convert.FromBase64String(icon(2)))
+                              Assert.Equal("Shuffle", phone.WaitFor("MEDIACUSTOMKEYS")(1))
+                              phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+                              Assert.Equal({"32 0 0 0", "32 0 2 0"}, waitForKeys(am, 2))
+                              phone.Send("PROGRAMLIST", "MEDIA")
+                              Assert.Equal("/usr/bin/sleep" & EOU & "Player", phone.WaitFor("MANAGEDPROGRAMLIST")(1))
+                          End Sub)
+    End Sub
+
+    ''' <summary>A web map: BROWSERNEWTAB sends Ctrl+T (no link under the pointer); WEBNAV pastes the
+    ''' link script into the address bar: Ctrl+L, Ctrl+V, Enter.</summary>
+    <Fact>
+    Public Sub BrowserNewTabAndWebNavigationSendTheirKeys()
+        Dim map As New Dictionary(Of String, String) From {{"ProgramKeys", table(
+            {"KEY", "sleep", "TYPE", "WEB", "BROWSERBACK", "Alt+Left", "PATH", "/usr/bin/sleep", "DESCRIPTION", "Browser"})}}
+        withFrontApp(map, Sub(am, phone, app)
+                              Assert.Equal("WEB", phone.WaitFor("SWITCHMODE")(1))
+                              phone.Send("PROGRAMKEY", "BROWSERNEWTAB", "", "")
+                              Assert.Equal({"17 0 0 0", "84 0 0 0", "84 0 2 0", "17 0 2 0"}, waitForKeys(am, 4))
+                              phone.Send("WEBNAV", "NEXT")
+                              Assert.Equal({"17 0 0 0", "76 0 0 0", "76 0 2 0", "17 0 2 0", "17 0 0 0", "86 0 0 0", "86 0 2 0", "17 0 2 0", "13 0 0 0", "13 0 2 0"},
+                                           waitForKeys(am, 14).Skip(4))
+                          End Sub)
+    End Sub
+
+    ''' <summary>HK1 is keys, HK2 a program, HK3 a Visual Basic script calling AirMouse; their names
+    ''' go out on connect.</summary>
+    <Fact>
+    Public Sub HotkeysRunKeysProgramAndScript()
+        Dim dir = Path.Combine(Path.GetTempPath(), "apptest-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim program = Path.Combine(dir, "prog.sh")
+        File.WriteAllText(program, "#!/bin/sh" & vbLf & "touch '" & dir & "/ran'" & vbLf)
+        Process.Start("chmod", "+x " & program).WaitForExit()
+        Dim bindings As New Dictionary(Of String, String) From {{"FunctionKeys", table(
+            {"KEY", "HK1", "Name", "Refresh", "isProgram", "False", "KeyString", "Control+F5"},
+            {"KEY", "HK2", "Name", "Prog", "isProgram", "True", "ProgramString", program},
+            {"KEY", "HK3", "Name", "Script", "isProgram", "False", "KeyString", SCRIPT_TAG & "Dim k = ""F"" & (4 + 5)" & vbCrLf & "KeyboardController.sendFromattedKeys(k)"})}}
+        Try
+            Using am As New AirMouseHarness(bindings), phone = am.ConnectPhone()
+                Assert.Equal({"Refresh", "Prog", "Script", "4"}, phone.WaitFor("HOTKEYS").Skip(1))
+                phone.Send("HOTKEY", "HK1")
+                Assert.Equal({"17 0 0 0", "116 0 0 0", "116 0 2 0", "17 0 2 0"}, waitForKeys(am, 4))
+                phone.Send("HOTKEY", "HK2")
+                phone.Send("HOTKEY", "HK3")
+                Assert.Equal({"120 0 0 0", "120 0 2 0"}, waitForKeys(am, 6).Skip(4))
+                Assert.True(File.Exists(Path.Combine(dir, "ran")))
+            End Using
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ''' <summary>A script that does not compile reports its error (line in the script) and none of
+    ''' it runs, not even the lines before the error.</summary>
+    <Fact>
+    Public Sub ScriptWithCompileErrorReportsAndDoesNotRun()
+        Dim bindings As New Dictionary(Of String, String) From {{"FunctionKeys", table(
+            {"KEY", "HK1", "Name", "Broken", "isProgram", "False", "KeyString", SCRIPT_TAG & "KeyboardController.sendFromattedKeys(""F9"")" & vbCrLf & "Dim n As NoSuchType"})}}
+        Using am As New AirMouseHarness(bindings), phone = am.ConnectPhone()
+            phone.Send("HOTKEY", "HK1")
+            Dim sw = Stopwatch.StartNew()
+            While Not am.Output().Contains("Script line 2: Type 'NoSuchType' is not defined.") AndAlso sw.ElapsedMilliseconds < 20000
+                Thread.Sleep(100)
+            End While
+            Assert.Contains("Script line 2: Type 'NoSuchType' is not defined.", am.Output())
+            Assert.Empty(keys(am))
+        End Using
+    End Sub
+
+    ''' <summary>The iTunes stand-in's answer to one request line: playing (1/0) first.</summary>
+    Private Shared Function ask(port As Integer, request As String) As String
+        Try
+            Using c As New Net.Sockets.TcpClient()
+                c.Connect(Net.IPAddress.Loopback, port)
+                Dim data = Text.Encoding.ASCII.GetBytes(request & vbLf)
+                c.GetStream().Write(data, 0, data.Length)
+                Return New StreamReader(c.GetStream()).ReadLine()
+            End Using
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>With the player in front and playing, a call starting pauses it instead of muting,
+    ''' and its end resumes it: the front process is known by its name (iTunes).</summary>
+    <Fact>
+    Public Sub IncomingCallPausesThePlayerInFront()
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Dim info As New ProcessStartInfo("mono", "iTunes.exe") With {.UseShellExecute = False, .RedirectStandardOutput = True,
+            .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
+        info.EnvironmentVariables("AIRMOUSE_ITUNES_PORT") = port.ToString()
+        Using itunes = Process.Start(info)
+            Try
+                Dim sw = Stopwatch.StartNew()
+                While ask(port, "STATE") Is Nothing AndAlso sw.ElapsedMilliseconds < 20000
+                    Thread.Sleep(200)
+                End While
+                Using am As New AirMouseHarness(desktop:="1001," & itunes.Id & ",iTunes",
+                                                env:=New Dictionary(Of String, String) From {{"AIRMOUSE_ITUNES_PORT", port.ToString()}}),
+                      phone = am.ConnectPhone()
+                    Assert.StartsWith("1", ask(port, "PLAYPAUSE"))
+                    phone.Send("KEY", "VOLMUTE", "ALT")
+                    sw.Restart()
+                    While ask(port, "STATE").StartsWith("1") AndAlso sw.ElapsedMilliseconds < 10000
+                        Thread.Sleep(100)
+                    End While
+                    Assert.StartsWith("0", ask(port, "STATE"))
+                    phone.Send("KEY", "VOLMUTE", "ALT+CTRL")
+                    sw.Restart()
+                    While ask(port, "STATE").StartsWith("0") AndAlso sw.ElapsedMilliseconds < 10000
+                        Thread.Sleep(100)
+                    End While
+                    Assert.StartsWith("1", ask(port, "STATE"))
+                    Assert.DoesNotContain(am.User32Lines(), Function(line) line.Contains(" 793 "))
+                End Using
+            Finally
+                itunes.Kill()
+            End Try
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,165 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+
+''' <summary>
+''' Media players and presentations (JOBS 10, 11) on the stand-in programs of stubs/ (iTunes,
+''' Spotify, POWERPNT), each started from AirMouse's folder on its own port.
+''' </summary>
+Public Class MediaTests
+
+    ''' <summary>A stand-in program (iTunes.exe, Spotify.exe, POWERPNT.exe) on a free port, ready
+    ''' once the port answers; killed on Dispose.</summary>
+    Private Class StandIn
+        Implements IDisposable
+
+        Public ReadOnly Port As Integer
+        Public ReadOnly Proc As Process
+
+        Public Sub New(exe As String, portVariable As String)
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            Port = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+            Dim info As New ProcessStartInfo("mono", exe) With {.UseShellExecute = False, .RedirectStandardOutput = True,
+                .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
+            info.EnvironmentVariables(portVariable) = Port.ToString()
+            Proc = Process.Start(info)
+            Dim sw = Stopwatch.StartNew()
+            Do While ask("STATE") Is Nothing
+                If sw.ElapsedMilliseconds > 20000 Then Throw New TimeoutException(exe & " did not listen")
+                Thread.Sleep(200)
+            Loop
+        End Sub
+
+        ''' <summary>The program's answer to one request line, as fields; Nothing when it does not
+        ''' answer.</summary>
+        Public Function ask(request As String) As String()
+            Try
+                Using c As New TcpClient()
+                    c.Connect(IPAddress.Loopback, Port)
+                    Dim s = c.GetStream()
+                    Dim data = Text.Encoding.ASCII.GetBytes(request & vbLf)
+                    s.Write(data, 0, data.Length)
+                    Return New StreamReader(s).ReadLine().Split(vbTab(0))
+                End Using
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>Waits until the program's state field index reads value; returns what it
+        ''' last read.</summary>
+        Public Function waitForState(index As Integer, value As String) As String
+            Dim sw = Stopwatch.StartNew()
+            Dim last As String
+            Do
+                last = ask("STATE")(index)
+                If last = value OrElse sw.ElapsedMilliseconds > 10000 Then Return last
+                Thread.Sleep(100)
+            Loop
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Try
+                Proc.Kill()
+                Proc.WaitForExit(5000)
+            Catch ex As Exception
+            End Try
+        End Sub
+    End Class
+
+    ''' <summary>The next message holding name whose fields (from name on) pass the check (a file
+    ''' frame carries no Chr(4) of its own, so it heads the message after it); all text received
+    ''' before it comes back in before. Nothing on timeout.</summary>
+    Private Shared Function waitFor(phone As PhoneClient, name As String, check As Func(Of String(), Boolean), Optional ByRef before As String = Nothing) As String()
+        Dim sw = Stopwatch.StartNew()
+        Dim seen As String = ""
+        Do
+            Dim fields = phone.WaitFor("", Math.Max(0, 15000 - CInt(sw.ElapsedMilliseconds)))
+            If fields Is Nothing Then Return Nothing
+            Dim message = String.Join(AirMouseHarness.EOR, fields)
+            Dim at = message.IndexOf(name)
+            If at >= 0 Then
+                Dim found = message.Substring(at).Split(AirMouseHarness.EOR(0))
+                If check(found) Then
+                    before = seen & message.Substring(0, at)
+                    Return found
+                End If
+            End If
+            seen &= message & AirMouseHarness.EOF
+        Loop
+    End Function
+
+    ''' <summary>The phone gets the album (art first) and track of iTunes on connecting; its
+    ''' PLAYPAUSE, TRACKNEXT and TRACKPREV drive the player, each answered by a track update.</summary>
+    <Fact>
+    Public Sub ITunesSendsTracksAndTakesControls()
+        Using itunes As New StandIn("iTunes.exe", "AIRMOUSE_ITUNES_PORT"),
+              am As New AirMouseHarness(env:=New Dictionary(Of String, String) From {{"AIRMOUSE_ITUNES_PORT", itunes.Port.ToString()}}),
+              phone = am.ConnectPhone()
+            Dim art As String = Nothing
+            Assert.Equal({"MEDIAALBUMUPDATE", "First Light", "The Stand-Ins", "AlbumArtwork.jpg", "iTunes"}, waitFor(phone, "MEDIAALBUMUPDATE", Function(f) True, art))
+            Assert.Contains("$$FILEINFO$$AlbumArtwork.jpg" & AirMouseHarness.EOR, art)
+            Assert.Equal({"MEDIATRACKUPDATE", "Morning Light", "1", "200", "0", "0"}, waitFor(phone, "MEDIATRACKUPDATE", Function(f) True))
+            phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+            Assert.NotNull(waitFor(phone, "MEDIATRACKUPDATE", Function(f) f(5) = "1"))
+            Assert.Equal("1", itunes.ask("STATE")(0))
+            phone.Send("PROGRAMKEY", "TRACKNEXT", "", "")
+            Assert.Equal("2", waitFor(phone, "MEDIATRACKUPDATE", Function(f) f(1) = "Second Song")(2))
+            phone.Send("PROGRAMKEY", "TRACKPREV", "", "")
+            Assert.NotNull(waitFor(phone, "MEDIATRACKUPDATE", Function(f) f(1) = "Morning Light"))
+            Assert.Equal("Morning Light", itunes.ask("STATE")(2))
+        End Using
+    End Sub
+
+    ''' <summary>Spotify takes the same keys (it sends no updates).</summary>
+    <Fact>
+    Public Sub SpotifyTakesControls()
+        Using spotify As New StandIn("Spotify.exe", "AIRMOUSE_SPOTIFY_PORT"),
+              am As New AirMouseHarness(env:=New Dictionary(Of String, String) From {{"AIRMOUSE_SPOTIFY_PORT", spotify.Port.ToString()}}),
+              phone = am.ConnectPhone()
+            phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+            Assert.Equal("1", spotify.waitForState(0, "1"))
+            phone.Send("PROGRAMKEY", "TRACKNEXT", "", "")
+            Assert.Equal("Second Song", spotify.waitForState(2, "Second Song"))
+            phone.Send("PROGRAMKEY", "TRACKPREV", "", "")
+            Assert.Equal("Morning Light", spotify.waitForState(2, "Morning Light"))
+        End Using
+    End Sub
+
+    ''' <summary>With PowerPoint in front the phone is switched to presentation mode and told the
+    ''' slide; the presentation keys drive the slide show, each change sent with its picture.</summary>
+    <Fact>
+    Public Sub PowerPointInFrontTakesPresentationKeys()
+        Using ppt As New StandIn("POWERPNT.exe", "AIRMOUSE_POWERPOINT_PORT"),
+              am As New AirMouseHarness(desktop:="2001," & ppt.Proc.Id & ",Deck",
+                                        env:=New Dictionary(Of String, String) From {{"AIRMOUSE_POWERPOINT_PORT", ppt.Port.ToString()}}),
+              phone = am.ConnectPhone()
+            Assert.Equal("PRESENTATION", phone.WaitFor("SWITCHMODE")(1))
+            Assert.Equal({"PRESENTATIONSLIDE", "0", "5"}, waitFor(phone, "PRESENTATIONSLIDE", Function(f) True))
+            phone.Send("PROGRAMKEY", "PRESENTATIONSTART", "", "")
+            Assert.Equal({"PRESENTATIONSLIDE", "1", "5"}, waitFor(phone, "PRESENTATIONSLIDE", Function(f) True))
+            Dim picture As String = Nothing
+            phone.Send("PROGRAMKEY", "PRESENTATIONNEXT", "", "")
+            Assert.Equal({"PRESENTATIONSLIDE", "2", "5"}, waitFor(phone, "PRESENTATIONSLIDE", Function(f) True, picture))
+            Assert.Contains("$$FILEINFO$$PresentationSlide.jpg" & AirMouseHarness.EOR, picture)
+            Assert.Equal("2", ppt.ask("STATE")(1))
+        End Using
+    End Sub
+
+    ''' <summary>With PowerPoint in front but its automation object out of reach, the keys go to it
+    ''' as the slide show's own keystrokes.</summary>
+    <Fact>
+    Public Sub PresentationKeysFallBackToKeystrokes()
+        Using ppt As New StandIn("POWERPNT.exe", "AIRMOUSE_POWERPOINT_PORT"),
+              am As New AirMouseHarness(desktop:="2001," & ppt.Proc.Id & ",Deck",
+                                        env:=New Dictionary(Of String, String) From {{"AIRMOUSE_POWERPOINT_PORT", "1"}}),
+              phone = am.ConnectPhone()
+            Assert.Equal("PRESENTATION", phone.WaitFor("SWITCHMODE")(1))
+            phone.Send("PROGRAMKEY", "PRESENTATIONNEXT", "", "")
+            Assert.NotNull(am.WaitForUser32("keybd_event 39 "))
+        End Using
+    End Sub
+
+End Class

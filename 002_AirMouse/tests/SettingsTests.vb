@@ -1,0 +1,257 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports System.Xml.Linq
+
+''' <summary>
+''' The settings window, tray menu, first run, hot key setup, updates and managed remotes (JOBS 1,
+''' 14, 15, 17), each from AirMouse's own start. The tests press the windows by their X window names
+''' (xdotool) and read the effects: the settings file, Mono's registry under HOME, the ports, the
+''' desktop stand-in's log and what AirMouse prints.
+''' </summary>
+Public Class SettingsTests
+
+    Private Shared ReadOnly StandIn As String = "https://localhost:" & If(Environment.GetEnvironmentVariable("STANDIN_PORT"), "8443")
+
+    <Fact>
+    Public Sub FirstRunRefusesEmptyEmailAndStoresGivenOne()
+        Using am As New AirMouseHarness(New Dictionary(Of String, String) From {{"EmailAddress", ""}})
+            Dim prompt = WaitWindow("Welcome to AirMouse. Please enter your e-mail address:")
+            Click(WaitWindow("OK"))
+            Assert.True(Until(Function() Windows("AirMouse").Length = 2), "no refusal message")
+            Xdo("key Return")
+            Click(prompt, 20, 48)
+            Xdo("type me@example.com")
+            Xdo("key Return")
+            Assert.True(Until(Function() Setting(am, "EmailAddress") = "me@example.com"))
+        End Using
+    End Sub
+
+    ''' <summary>The port box drops letters; Apply stores the port and the server moves to it.</summary>
+    <Fact>
+    Public Sub ApplyStoresChangedPortAndServerListensOnIt()
+        Using am As New AirMouseHarness()
+            Dim newPort = FreePort()
+            Click(WaitWindow("Port:"), 50, 5)
+            Xdo("key End BackSpace BackSpace BackSpace BackSpace BackSpace")
+            Xdo("type " & newPort.ToString().Insert(2, "x"))
+            Click(WaitWindow("Apply"))
+            Assert.True(Until(Function() Setting(am, "ServerPort") = newPort.ToString()))
+            Dim phone As PhoneClient = Nothing
+            Assert.True(Until(Function()
+                                  Try
+                                      phone = PhoneClient.Tcp(newPort)
+                                      Return True
+                                  Catch ex As SocketException
+                                      Return False
+                                  End Try
+                              End Function))
+            Using phone
+                phone.Send("CONNECT", "", "5")
+                Assert.Equal("YES", phone.WaitFor("CONNECTED")(1))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Reset keeps the e-mail address; everything else returns to its default, ProgramKeys
+    ''' to the default players and browsers.</summary>
+    <Fact>
+    Public Sub ResetRestoresDefaults()
+        Dim seeded As New Dictionary(Of String, String) From {{"Pass", "secret"}, {"NonUSKeyboard", "True"},
+            {"FunctionKeys", "<ProgramKeys><Program><KEY>HK1</KEY><Name>A</Name><isProgram>False</isProgram><KeyString>F5</KeyString></Program></ProgramKeys>"}}
+        Using am As New AirMouseHarness(seeded)
+            Menu(1)
+            Click(WaitWindow("Yes"))
+            Assert.True(Until(Function() Setting(am, "ServerPort") = "9099"))
+            Assert.Equal("", Setting(am, "Pass"))
+            Assert.Equal("False", Setting(am, "NonUSKeyboard"))
+            Assert.Equal("", Setting(am, "FunctionKeys"))
+            Assert.Contains("<KEY>vlc</KEY>", Setting(am, "ProgramKeys"))
+            Assert.Equal("phone@example.com", Setting(am, "EmailAddress"))
+        End Using
+    End Sub
+
+    ''' <summary>Bonjour is stored when clicked, Non-US Keyboard by Apply.</summary>
+    <Fact>
+    Public Sub BonjourAndNonUSKeyboardToggleAndPersist()
+        Using am As New AirMouseHarness()
+            Menu(2)
+            Assert.True(Until(Function() Setting(am, "BonjourEnabled") = "True"))
+            Menu(3)
+            Click(WaitWindow("Apply"))
+            Assert.True(Until(Function() Setting(am, "NonUSKeyboard") = "True"))
+            Menu(2)
+            Assert.True(Until(Function() Setting(am, "BonjourEnabled") = "False"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartWithWindowsWritesAndRemovesRunValue()
+        Using am As New AirMouseHarness()
+            Dim values = Path.Combine(am.HomeDir, ".mono", "registry", "CurrentUser", "software", "microsoft", "windows", "currentversion", "run", "values.xml")
+            Dim checkbox = WaitWindow("Start with Windows")
+            Click(checkbox, 6, 9)
+            Assert.True(Until(Function() File.Exists(values) AndAlso File.ReadAllText(values).Contains("AirMouse.exe")))
+            Assert.Equal("True", Setting(am, "StartWithWindows"))
+            Click(checkbox, 6, 9)
+            Assert.True(Until(Function() Not File.ReadAllText(values).Contains("AirMouse.exe")))
+        End Using
+    End Sub
+
+    ''' <summary>The menu's check reports the stand-in's version, and an unreachable server.</summary>
+    <Fact>
+    Public Sub CheckForUpdatesReportsStandInAnswer()
+        Using am As New AirMouseHarness(standIn:=True)
+            Try
+                Api("/test/version", "{""version"":""9.0.0.0""}")
+                Menu(5)
+                Assert.True(Until(Function() am.Output().Contains("Update check: Version 9.0.0.0 is available. This is version 1.0.0.0.")))
+                Click(WaitWindow("OK"))
+            Finally
+                Api("/test/version", "{""version"":""1.0.0.0""}")
+            End Try
+        End Using
+        Using am As New AirMouseHarness(New Dictionary(Of String, String) From {{"ServerAppUrl", "localhost:" & FreePort() & "/app"}})
+            Assert.True(Until(Function() am.Output().Contains("Update check: The update server could not be reached.")))
+            Menu(5)
+            WaitWindow("Check For Updates")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckRemotesStoresStandInRemotesInProgramKeysManaged()
+        Using am As New AirMouseHarness(standIn:=True), phone = am.ConnectPhone()
+            Try
+                Api("/test/remotes", "[{""KEY"":""Tunes"",""PID"":""7"",""TYPE"":""MEDIA"",""PLAYPAUSE"":""Space"",""ModifiedDate"":""2024-03-04""}]")
+                phone.Send("CHECKREMOTES", "")
+                Assert.True(Until(Function() Setting(am, "ProgramKeysManaged").Contains("<PLAYPAUSE>Space</PLAYPAUSE>")))
+                Assert.Contains("<KEY>tunes</KEY>", Setting(am, "ProgramKeysManaged"))
+                Assert.Contains("<Active>True</Active>", Setting(am, "ProgramKeysManaged"))
+                Assert.Equal("2024-03-04", Setting(am, "LastRemoteUpdateDate"))
+            Finally
+                Api("/test/remotes", "[]")
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>HK1 set to F5 and named in the dialog is saved, named on connect and run by HOTKEY.</summary>
+    <Fact>
+    Public Sub HotKeySetupSavesBindingThatHotkeyRuns()
+        Using am As New AirMouseHarness()
+            Click(WaitWindow("Hot Key Setup"))
+            Click(Topmost("..."))
+            Click(WaitWindow("Action:"), 55, 5)
+            Xdo("type F5")
+            Click(Topmost("OK"))
+            Assert.True(Until(Function() Windows("New Action").Length = 0))
+            Click(WaitWindow("1:"), 45, 3)
+            Xdo("type Refresh")
+            Click(Topmost("OK"))
+            Assert.True(Until(Function() Setting(am, "FunctionKeys").Contains("<KeyString>F5</KeyString>")))
+            Using phone = am.ConnectPhone()
+                Assert.Equal("Refresh", phone.WaitFor("HOTKEYS")(1))
+                phone.Send("HOTKEY", "HK1")
+                Assert.NotNull(am.WaitForUser32("keybd_event 116 "))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Exit ends the program; the UAC helper's error path (no services on Mono) shows first.</summary>
+    <Fact>
+    Public Sub ExitEndsProgram()
+        Using am As New AirMouseHarness()
+            Assert.Contains("UAC service:", am.Output())
+            Menu(6)
+            Assert.True(Until(Function()
+                                  Try
+                                      Using c As New TcpClient()
+                                          c.Connect(IPAddress.Loopback, am.Port)
+                                      End Using
+                                      Return False
+                                  Catch ex As SocketException
+                                      Return True
+                                  End Try
+                              End Function))
+        End Using
+    End Sub
+
+    ' ---- helpers ----
+
+    ''' <summary>A user setting's value as AirMouse saved it ("" when absent or empty).</summary>
+    Private Shared Function Setting(am As AirMouseHarness, name As String) As String
+        Dim doc = XDocument.Parse(File.ReadAllText(am.UserConfigPath))
+        Dim node = doc.Descendants("setting").FirstOrDefault(Function(s) s.Attribute("name").Value = name)
+        Return If(node Is Nothing, "", node.Element("value").Value)
+    End Function
+
+    ''' <summary>Opens the File menu and picks its n-th item by keyboard (1 = Reset settings...).</summary>
+    Private Shared Sub Menu(item As Integer)
+        Click(WaitWindow("MenuStrip1"), 18, 12)
+        Thread.Sleep(500)
+        Xdo("key " & String.Join(" ", Enumerable.Repeat("Down", item)) & " Return")
+        Thread.Sleep(500)
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ''' <summary>POSTs JSON to the stand-in server's test calls.</summary>
+    Private Shared Sub Api(path As String, json As String)
+        Using client As New WebClient()
+            client.Headers(HttpRequestHeader.ContentType) = "application/json"
+            client.UploadString(StandIn & path, json)
+        End Using
+    End Sub
+
+    Private Shared Function Xdo(arguments As String) As String
+        Return Run("xdotool", arguments)
+    End Function
+
+    Private Shared Function Run(file As String, arguments As String) As String
+        Dim info As New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(info)
+            Dim output = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output.Trim()
+        End Using
+    End Function
+
+    ''' <summary>The shown X windows named exactly name.</summary>
+    Private Shared Function Windows(name As String) As String()
+        Return Xdo("search --onlyvisible --name ""^" & Text.RegularExpressions.Regex.Escape(name) & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Private Shared Function WaitWindow(name As String) As String
+        Dim found As String() = Nothing
+        If Not Until(Function()
+                         found = Windows(name)
+                         Return found.Length > 0
+                     End Function) Then Throw New TimeoutException("no window " & name)
+        Return found(0)
+    End Function
+
+    ''' <summary>Of the shown windows named name, the one highest on the screen.</summary>
+    Private Shared Function Topmost(name As String) As String
+        WaitWindow(name)
+        Return Windows(name).OrderBy(Function(w) CInt(Text.RegularExpressions.Regex.Match(Run("xwininfo", "-id " & w), "Absolute upper-left Y: +(-?\d+)").Groups(1).Value)).First()
+    End Function
+
+    Private Shared Sub Click(window As String, Optional x As Integer = 10, Optional y As Integer = 10)
+        Xdo("mousemove --window " & window & " " & x & " " & y & " click 1")
+        Thread.Sleep(300)
+    End Sub
+
+    Private Shared Function Until(test As Func(Of Boolean), Optional timeoutMs As Integer = 20000) As Boolean
+        Dim sw = Stopwatch.StartNew()
+        Do
+            If test() Then Return True
+            If sw.ElapsedMilliseconds > timeoutMs Then Return False
+            Thread.Sleep(200)
+        Loop
+    End Function
+
+End Class
