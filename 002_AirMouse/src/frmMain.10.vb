@@ -265,10 +265,13 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Once a minute a minimized window leaves the taskbar for the tray, where Restore brings it back.
+    ''' Once a minute, while the window is showing, its pointer status follows a remote desktop
+    ''' session that began or ended since.
     ''' </summary>
     Private Sub windowShowingTimer_Tick(sender As Object, e As EventArgs) Handles windowShowingTimer.Tick
-        If Me.Visible AndAlso Me.WindowState = FormWindowState.Minimized Then Me.Hide()
+        If Not Me.Visible Then Return
+        rdpFakeMousePointer = isRemoteDesktopSession()
+        updateMouseMovementStatus()
     End Sub
 
     Private Sub Label_Click(sender As Object, e As EventArgs) Handles Label1.Click, Label3.Click, Label5.Click, Label6.Click, Label7.Click, Label8.Click, Label9.Click, Label10.Click,

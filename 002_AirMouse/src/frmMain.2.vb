@@ -416,10 +416,7 @@ Partial Public Class frmMain
         If Not isConnected Then
             stopApplicationPolling(False)
             ' That stops the polling timer, which would notice the phone gone; so it is noticed here.
-            If currentHasConnections And Not hasConnections() Then
-                currentHasConnections = False
-                didDisconnect()
-            End If
+            If clientConnectedOnType = ConnectionTypeID.SOCKET_CONNECTION_TYPE_ID And Not hasConnections() Then didDisconnect()
 
         Else
             Dim remoteIpEndPoint As IPEndPoint = CType(clientObj.client.Client.RemoteEndPoint, IPEndPoint)

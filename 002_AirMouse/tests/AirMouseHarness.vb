@@ -245,11 +245,16 @@ Public Class PhoneClient
 
     Public Shared Function WebSocket(Optional port As Integer = 9097) As PhoneClient
         Dim p As New PhoneClient()
-        p.ws = New WebSocketSharp.WebSocket("ws://127.0.0.1:" & port & "/")
-        AddHandler p.ws.OnMessage, Sub(s, e) p.add(If(e.IsText, e.Data, Encoding.UTF8.GetString(e.RawData)))
-        p.ws.Connect()
-        If p.ws.ReadyState <> WebSocketSharp.WebSocketState.Open Then Throw New Exception("WebSocket did not open")
-        Return p
+        ' The WebSocket server starts just after the TCP one the harness waits for.
+        Dim sw = Stopwatch.StartNew()
+        Do
+            p.ws = New WebSocketSharp.WebSocket("ws://127.0.0.1:" & port & "/")
+            AddHandler p.ws.OnMessage, Sub(s, e) p.add(If(e.IsText, e.Data, Encoding.UTF8.GetString(e.RawData)))
+            p.ws.Connect()
+            If p.ws.ReadyState = WebSocketSharp.WebSocketState.Open Then Return p
+            Thread.Sleep(250)
+        Loop While sw.ElapsedMilliseconds < 10000
+        Throw New Exception("WebSocket did not open")
     End Function
 
     Private Sub readTcp()

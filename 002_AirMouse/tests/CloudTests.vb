@@ -30,7 +30,7 @@ Public Class CloudTests
             WaitWindow("Not signed in")
             Assert.Empty(Windows("Subscription: Inactive"))
             Assert.Equal("", CloudSetting(am, "CloudGatewayDeviceID"))
-            Assert.False(Api("GET", "/test/devices").First(Function(d) d.Value(Of String)("id") = deviceId).Value(Of Boolean)("signedIn"))
+            Assert.False(Api("GET", "/test/devices").Single(Function(d) d.Value(Of String)("id") = deviceId).Value(Of Boolean)("signedIn"))
         End Using
     End Sub
 
@@ -67,7 +67,7 @@ Public Class CloudTests
         End Try
     End Sub
 
-    ''' <summary>Unpaid, Show Temporary QR Code is disabled and starts nothing. Paid (the test's own
+    ''' <summary>Unpaid, Show Temporary QR Code starts no session (it is disabled). Paid (the test's own
     ''' call), it shows the QR of a session the stand-in knows; a browser joining closes it; a wrong
     ''' password gets "Incorrect password", the right one an access token, and input.move moves the
     ''' pointer; the token works on the next session until Revoke.</summary>

@@ -30,7 +30,7 @@ Public Class SettingsTests
     ''' <summary>The port box drops letters; Apply stores the port and the server moves to it.</summary>
     <Fact>
     Public Sub ApplyStoresChangedPortAndServerListensOnIt()
-        Using am As New AirMouseHarness()
+        Using am = Start()
             Dim newPort = FreePort()
             Click(WaitWindow("Port:"), 50, 5)
             Xdo("key End BackSpace BackSpace BackSpace BackSpace BackSpace")
@@ -59,7 +59,7 @@ Public Class SettingsTests
     Public Sub ResetRestoresDefaults()
         Dim seeded As New Dictionary(Of String, String) From {{"Pass", "secret"}, {"NonUSKeyboard", "True"},
             {"FunctionKeys", "<ProgramKeys><Program><KEY>HK1</KEY><Name>A</Name><isProgram>False</isProgram><KeyString>F5</KeyString></Program></ProgramKeys>"}}
-        Using am As New AirMouseHarness(seeded)
+        Using am = Start(seeded)
             Menu(1)
             Click(WaitWindow("Yes"))
             Assert.True(Until(Function() Setting(am, "ServerPort") = "9099"))
@@ -74,7 +74,7 @@ Public Class SettingsTests
     ''' <summary>Bonjour is stored when clicked, Non-US Keyboard by Apply.</summary>
     <Fact>
     Public Sub BonjourAndNonUSKeyboardToggleAndPersist()
-        Using am As New AirMouseHarness()
+        Using am = Start()
             Menu(2)
             Assert.True(Until(Function() Setting(am, "BonjourEnabled") = "True"))
             Menu(3)
@@ -87,7 +87,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub StartWithWindowsWritesAndRemovesRunValue()
-        Using am As New AirMouseHarness()
+        Using am = Start()
             Dim values = Path.Combine(am.HomeDir, ".mono", "registry", "CurrentUser", "software", "microsoft", "windows", "currentversion", "run", "values.xml")
             Dim checkbox = WaitWindow("Start with Windows")
             Click(checkbox, 6, 9)
@@ -101,7 +101,7 @@ Public Class SettingsTests
     ''' <summary>The menu's check reports the stand-in's version, and an unreachable server.</summary>
     <Fact>
     Public Sub CheckForUpdatesReportsStandInAnswer()
-        Using am As New AirMouseHarness(standIn:=True)
+        Using am = Start(standIn:=True)
             Try
                 Api("/test/version", "{""version"":""9.0.0.0""}")
                 Menu(5)
@@ -111,7 +111,7 @@ Public Class SettingsTests
                 Api("/test/version", "{""version"":""1.0.0.0""}")
             End Try
         End Using
-        Using am As New AirMouseHarness(New Dictionary(Of String, String) From {{"ServerAppUrl", "localhost:" & FreePort() & "/app"}})
+        Using am = Start(New Dictionary(Of String, String) From {{"ServerAppUrl", "localhost:" & FreePort() & "/app"}})
             Assert.True(Until(Function() am.Output().Contains("Update check: The update server could not be reached.")))
             Menu(5)
             WaitWindow("Check For Updates")
@@ -120,7 +120,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub CheckRemotesStoresStandInRemotesInProgramKeysManaged()
-        Using am As New AirMouseHarness(standIn:=True), phone = am.ConnectPhone()
+        Using am = Start(standIn:=True), phone = am.ConnectPhone()
             Try
                 Api("/test/remotes", "[{""KEY"":""Tunes"",""PID"":""7"",""TYPE"":""MEDIA"",""PLAYPAUSE"":""Space"",""ModifiedDate"":""2024-03-04""}]")
                 phone.Send("CHECKREMOTES", "")
@@ -137,7 +137,7 @@ Public Class SettingsTests
     ''' <summary>HK1 set to F5 and named in the dialog is saved, named on connect and run by HOTKEY.</summary>
     <Fact>
     Public Sub HotKeySetupSavesBindingThatHotkeyRuns()
-        Using am As New AirMouseHarness()
+        Using am = Start()
             Click(WaitWindow("Hot Key Setup"))
             Click(Topmost("..."))
             Click(WaitWindow("Action:"), 55, 5)
@@ -159,7 +159,7 @@ Public Class SettingsTests
     ''' <summary>Exit ends the program; the UAC helper's error path (no services on Mono) shows first.</summary>
     <Fact>
     Public Sub ExitEndsProgram()
-        Using am As New AirMouseHarness()
+        Using am = Start()
             Assert.Contains("UAC service:", am.Output())
             Menu(6)
             Assert.True(Until(Function()
@@ -176,6 +176,18 @@ Public Class SettingsTests
     End Sub
 
     ' ---- helpers ----
+
+    ''' <summary>AirMouse started with settings, its first-run cloud prompt closed with Not Now.</summary>
+    Private Shared Function Start(Optional settings As Dictionary(Of String, String) = Nothing, Optional standIn As Boolean = False) As AirMouseHarness
+        Dim am As New AirMouseHarness(settings, standIn:=standIn)
+        Try
+            Click(WaitWindow("Not Now"))
+        Catch
+            am.Dispose()
+            Throw
+        End Try
+        Return am
+    End Function
 
     ''' <summary>A user setting's value as AirMouse saved it ("" when absent or empty).</summary>
     Private Shared Function Setting(am As AirMouseHarness, name As String) As String
