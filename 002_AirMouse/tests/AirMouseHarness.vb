@@ -91,7 +91,12 @@ Public Class AirMouseHarness
         Dim sw = Stopwatch.StartNew()
         While Not listening()
             If proc.HasExited Then Throw New Exception("AirMouse exited: " & Output())
-            If sw.ElapsedMilliseconds > 60000 Then Throw New TimeoutException("AirMouse did not listen: " & Output())
+            If sw.ElapsedMilliseconds > 60000 Then
+                ' No Using ever gets this instance to dispose.
+                Dim text = Output()
+                Dispose()
+                Throw New TimeoutException("AirMouse did not listen: " & text)
+            End If
             Thread.Sleep(250)
         End While
     End Sub
