@@ -139,14 +139,14 @@ Public Class SettingsTests
     Public Sub HotKeySetupSavesBindingThatHotkeyRuns()
         Using am = Start()
             Click(WaitWindow("Hot Key Setup"))
-            Click(Topmost("..."))
+            Click(Made("...", True))
             Click(WaitWindow("Action:"), 55, 5)
             Xdo("type F5")
-            Click(Topmost("OK"))
+            Click(Made("OK", False))
             Assert.True(Until(Function() Windows("New Action").Length = 0))
             Click(WaitWindow("1:"), 45, 3)
             Xdo("type Refresh")
-            Click(Topmost("OK"))
+            Click(Made("OK", False))
             Assert.True(Until(Function() Setting(am, "FunctionKeys").Contains("<KeyString>F5</KeyString>")))
             Using phone = am.ConnectPhone()
                 Assert.Equal("Refresh", phone.WaitFor("HOTKEYS")(1))
@@ -220,11 +220,7 @@ Public Class SettingsTests
     End Sub
 
     Private Shared Function Xdo(arguments As String) As String
-        Return Run("xdotool", arguments)
-    End Function
-
-    Private Shared Function Run(file As String, arguments As String) As String
-        Dim info As New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p = Process.Start(info)
             Dim output = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
@@ -246,10 +242,12 @@ Public Class SettingsTests
         Return found(0)
     End Function
 
-    ''' <summary>Of the shown windows named name, the one highest on the screen.</summary>
-    Private Shared Function Topmost(name As String) As String
+    ''' <summary>Of the shown windows named name, the one made first or last: X window ids grow as
+    ''' the controls are created, in the order their forms add them.</summary>
+    Private Shared Function Made(name As String, first As Boolean) As String
         WaitWindow(name)
-        Return Windows(name).OrderBy(Function(w) CInt(Text.RegularExpressions.Regex.Match(Run("xwininfo", "-id " & w), "Absolute upper-left Y: +(-?\d+)").Groups(1).Value)).First()
+        Dim ids = Windows(name).OrderBy(Function(w) CLng(w))
+        Return If(first, ids.First(), ids.Last())
     End Function
 
     Private Shared Sub Click(window As String, Optional x As Integer = 10, Optional y As Integer = 10)
