@@ -18,4 +18,4 @@ fi
 "$root/stubs/StandInServer/start.sh"
 
 runner="$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)"
-mono "$runner" "$root/002_AirMouse/tests/bin/Debug/net48/AirMouse.Tests.dll" "$@"
+mono "$runner" "$root/002_AirMouse/tests/bin/Debug/net48/AirMouse.Tests.dll" -noshadow "$@"
