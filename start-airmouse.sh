@@ -9,4 +9,9 @@ export MONO_IOMAP=all
 export AIRMOUSE_USER32_LOG="${AIRMOUSE_USER32_LOG:-$root/stubs/desktop/user32.log}"
 export AIRMOUSE_DESKTOP="${AIRMOUSE_DESKTOP:-$root/stubs/desktop/desktop.txt}"
 cd "$root/002_AirMouse/src/bin/Debug/net48"
-exec mono AirMouse.exe "$@"
+# Mono names another process after its executable file, so AirMouse runs on a copy of the Mono
+# runtime named AirMouse: its single-instance check looks for other processes by that name.
+runtime="${TMPDIR:-/tmp}/airmouse-bin/AirMouse"
+mkdir -p "$(dirname "$runtime")"
+[ "$runtime" -nt "$(readlink -f "$(command -v mono)")" ] || cp "$(readlink -f "$(command -v mono)")" "$runtime"
+exec -a AirMouse "$runtime" AirMouse.exe "$@"
