@@ -318,3 +318,110 @@ Public Class PhoneClient
         If tcpClient IsNot Nothing Then tcpClient.Close()
     End Sub
 End Class
+
+''' <summary>A stand-in program (iTunes.exe, Spotify.exe, POWERPNT.exe) on a free port, ready
+''' once the port answers; killed on Dispose.</summary>
+Public Class StandIn
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer
+    Public ReadOnly Proc As Process
+
+    Public Sub New(exe As String, portVariable As String)
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim info As New ProcessStartInfo("mono", exe) With {.UseShellExecute = False, .RedirectStandardOutput = True,
+            .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
+        info.EnvironmentVariables(portVariable) = Port.ToString()
+        Proc = Process.Start(info)
+        Dim sw = Stopwatch.StartNew()
+        Do While ask("STATE") Is Nothing
+            If sw.ElapsedMilliseconds > 20000 Then Throw New TimeoutException(exe & " did not listen")
+            Thread.Sleep(200)
+        Loop
+    End Sub
+
+    ''' <summary>The program's answer to one request line, as fields; Nothing when it does not
+    ''' answer.</summary>
+    Public Function ask(request As String) As String()
+        Try
+            Using c As New TcpClient()
+                c.Connect(IPAddress.Loopback, Port)
+                Dim s = c.GetStream()
+                Dim data = Text.Encoding.ASCII.GetBytes(request & vbLf)
+                s.Write(data, 0, data.Length)
+                Return New StreamReader(s).ReadLine().Split(vbTab(0))
+            End Using
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>Waits until the program's state field index reads value; returns what it
+    ''' last read.</summary>
+    Public Function waitForState(index As Integer, value As String) As String
+        Dim sw = Stopwatch.StartNew()
+        Dim last As String
+        Do
+            last = ask("STATE")(index)
+            If last = value OrElse sw.ElapsedMilliseconds > 10000 Then Return last
+            Thread.Sleep(100)
+        Loop
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Proc.Kill()
+            Proc.WaitForExit(5000)
+        Catch ex As Exception
+        End Try
+    End Sub
+End Class
+
+''' <summary>The X windows of the tests' display, through xdotool, and waiting.</summary>
+Public Module XWindows
+
+    Public Function Xdo(arguments As String) As String
+        Return Run("xdotool", arguments)
+    End Function
+
+    Public Function Run(file As String, arguments As String) As String
+        Dim info As New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(info)
+            Dim output = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output.Trim()
+        End Using
+    End Function
+
+    ''' <summary>The visible X windows named exactly name (top: top-level windows only).</summary>
+    Public Function ShownWindows(name As String, Optional top As Boolean = False) As String()
+        Return Xdo("search --onlyvisible " & If(top, "--maxdepth 1 ", "") & "--name ""^" & Text.RegularExpressions.Regex.Escape(name) & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Public Function WaitWindow(name As String, Optional top As Boolean = False) As String
+        Dim found As String() = Nothing
+        If Not Until(Function()
+                         found = ShownWindows(name, top)
+                         Return found.Length > 0
+                     End Function) Then Throw New TimeoutException("no window " & name)
+        Return found(0)
+    End Function
+
+    Public Sub Click(window As String, Optional x As Integer = 10, Optional y As Integer = 10)
+        Xdo("mousemove --window " & window & " " & x & " " & y & " click 1")
+        Thread.Sleep(300)
+    End Sub
+
+    Public Function Until(test As Func(Of Boolean), Optional timeoutMs As Integer = 20000) As Boolean
+        Dim sw = Stopwatch.StartNew()
+        Do
+            If test() Then Return True
+            If sw.ElapsedMilliseconds > timeoutMs Then Return False
+            Thread.Sleep(200)
+        Loop
+    End Function
+
+End Module

@@ -28,7 +28,7 @@ Public Class CloudTests
 
             Click(WaitWindow("Sign Out"))
             WaitWindow("Not signed in")
-            Assert.Empty(Windows("Subscription: Inactive"))
+            Assert.Empty(ShownWindows("Subscription: Inactive"))
             Assert.Equal("", CloudSetting(am, "CloudGatewayDeviceID"))
             Assert.False(Api("GET", "/test/devices").Single(Function(d) d.Value(Of String)("id") = deviceId).Value(Of Boolean)("signedIn"))
         End Using
@@ -177,7 +177,7 @@ Public Class CloudTests
         Dim url = ReadQr(qr)
         Assert.Contains(Api("GET", "/test/web-remote/sessions"), Function(s) s.Value(Of String)("webUrl") = url AndAlso s.Value(Of String)("mode") = "one_time")
         Dim browser As New Browser(url.Substring(url.LastIndexOf("/"c) + 1))
-        Assert.True(Until(Function() Windows("Web Remote", True).Length = 0))
+        Assert.True(Until(Function() ShownWindows("Web Remote", True).Length = 0))
         Return browser
     End Function
 
@@ -202,47 +202,6 @@ Public Class CloudTests
     End Function
 
     ' ---- windows (xdotool) ----
-
-    Private Shared Function Xdo(arguments As String) As String
-        Return Run("xdotool", arguments)
-    End Function
-
-    Private Shared Function Run(file As String, arguments As String) As String
-        Dim info As New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(info)
-            Dim output = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
-
-    ''' <summary>The visible X windows named exactly name (top: top-level windows only).</summary>
-    Private Shared Function Windows(name As String, Optional top As Boolean = False) As String()
-        Return Xdo("search --onlyvisible " & If(top, "--maxdepth 1 ", "") & "--name ""^" & name & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-    End Function
-
-    Private Shared Function WaitWindow(name As String, Optional top As Boolean = False) As String
-        Dim found As String() = Nothing
-        If Not Until(Function()
-                         found = Windows(name, top)
-                         Return found.Length > 0
-                     End Function) Then Throw New TimeoutException("no window " & name)
-        Return found(0)
-    End Function
-
-    Private Shared Sub Click(window As String, Optional x As Integer = 10, Optional y As Integer = 10)
-        Xdo("mousemove --window " & window & " " & x & " " & y & " click 1")
-        Thread.Sleep(300)
-    End Sub
-
-    Private Shared Function Until(test As Func(Of Boolean), Optional timeoutMs As Integer = 20000) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        Do
-            If test() Then Return True
-            If sw.ElapsedMilliseconds > timeoutMs Then Return False
-            Thread.Sleep(200)
-        Loop
-    End Function
 
     ''' <summary>
     ''' The phone on the gateway: a connection request with an offer, then the device's data channel,

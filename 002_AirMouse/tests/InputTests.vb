@@ -91,49 +91,19 @@ Public Class InputTests
     ''' nothing is muted.</summary>
     <Fact>
     Public Sub IncomingCallPausesThenResumesPlayer()
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        ' The stand-in player answers one line, its state (playing 1 or 0 first), per connection.
-        Dim ask = Function(request As String) As String
-                      Try
-                          Using c As New Net.Sockets.TcpClient("127.0.0.1", port), w As New StreamWriter(c.GetStream())
-                              w.Write(request & vbLf)
-                              w.Flush()
-                              Return New StreamReader(c.GetStream()).ReadLine().Substring(0, 1)
-                          End Using
-                      Catch ex As Exception
-                          Return Nothing
-                      End Try
-                  End Function
-        Dim info As New ProcessStartInfo("mono", "iTunes.exe") With {.UseShellExecute = False, .RedirectStandardOutput = True,
-            .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
-        info.EnvironmentVariables("AIRMOUSE_ITUNES_PORT") = port.ToString()
-        Using itunes = Process.Start(info)
-            Try
-                Dim sw = Stopwatch.StartNew()
-                While ask("PLAY") Is Nothing AndAlso sw.ElapsedMilliseconds < 20000
-                    Thread.Sleep(200)
-                End While
-                Using am As New AirMouseHarness(desktop:="7001," & itunes.Id & ",iTunes", env:=New Dictionary(Of String, String) From {{"AIRMOUSE_ITUNES_PORT", port.ToString()}}),
-                      phone = am.ConnectPhone()
-                    ' Noticing iTunes in front hides notifications; that comes first.
-                    Assert.NotNull(phone.WaitFor("SWITCHMODE"))
-                    phone.Send("KEY", "VOLMUTE", "ALT")
-                    Assert.True(notificationShown())
-                    Assert.Equal("0", ask("STATE"))
-                    phone.Send("KEY", "VOLMUTE", "ALT+CTRL")
-                    sw.Restart()
-                    While ask("STATE") <> "1" AndAlso sw.ElapsedMilliseconds < 10000
-                        Thread.Sleep(100)
-                    End While
-                    Assert.Equal("1", ask("STATE"))
-                    Assert.DoesNotContain(calls(am, "SendMessage"), Function(c) c.Contains(" 793 "))
-                End Using
-            Finally
-                itunes.Kill()
-            End Try
+        Using itunes As New StandIn("iTunes.exe", "AIRMOUSE_ITUNES_PORT")
+            itunes.ask("PLAY")
+            Using am As New AirMouseHarness(desktop:="7001," & itunes.Proc.Id & ",iTunes", env:=New Dictionary(Of String, String) From {{"AIRMOUSE_ITUNES_PORT", itunes.Port.ToString()}}),
+                  phone = am.ConnectPhone()
+                ' Noticing iTunes in front hides notifications; that comes first.
+                Assert.NotNull(phone.WaitFor("SWITCHMODE"))
+                phone.Send("KEY", "VOLMUTE", "ALT")
+                Assert.True(notificationShown())
+                Assert.Equal("0", itunes.ask("STATE")(0))
+                phone.Send("KEY", "VOLMUTE", "ALT+CTRL")
+                Assert.Equal("1", itunes.waitForState(0, "1"))
+                Assert.DoesNotContain(calls(am, "SendMessage"), Function(c) c.Contains(" 793 "))
+            End Using
         End Using
     End Sub
 

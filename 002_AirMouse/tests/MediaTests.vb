@@ -8,67 +8,6 @@ Imports System.Threading
 ''' </summary>
 Public Class MediaTests
 
-    ''' <summary>A stand-in program (iTunes.exe, Spotify.exe, POWERPNT.exe) on a free port, ready
-    ''' once the port answers; killed on Dispose.</summary>
-    Private Class StandIn
-        Implements IDisposable
-
-        Public ReadOnly Port As Integer
-        Public ReadOnly Proc As Process
-
-        Public Sub New(exe As String, portVariable As String)
-            Dim l As New TcpListener(IPAddress.Loopback, 0)
-            l.Start()
-            Port = CType(l.LocalEndpoint, IPEndPoint).Port
-            l.Stop()
-            Dim info As New ProcessStartInfo("mono", exe) With {.UseShellExecute = False, .RedirectStandardOutput = True,
-                .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
-            info.EnvironmentVariables(portVariable) = Port.ToString()
-            Proc = Process.Start(info)
-            Dim sw = Stopwatch.StartNew()
-            Do While ask("STATE") Is Nothing
-                If sw.ElapsedMilliseconds > 20000 Then Throw New TimeoutException(exe & " did not listen")
-                Thread.Sleep(200)
-            Loop
-        End Sub
-
-        ''' <summary>The program's answer to one request line, as fields; Nothing when it does not
-        ''' answer.</summary>
-        Public Function ask(request As String) As String()
-            Try
-                Using c As New TcpClient()
-                    c.Connect(IPAddress.Loopback, Port)
-                    Dim s = c.GetStream()
-                    Dim data = Text.Encoding.ASCII.GetBytes(request & vbLf)
-                    s.Write(data, 0, data.Length)
-                    Return New StreamReader(s).ReadLine().Split(vbTab(0))
-                End Using
-            Catch ex As Exception
-                Return Nothing
-            End Try
-        End Function
-
-        ''' <summary>Waits until the program's state field index reads value; returns what it
-        ''' last read.</summary>
-        Public Function waitForState(index As Integer, value As String) As String
-            Dim sw = Stopwatch.StartNew()
-            Dim last As String
-            Do
-                last = ask("STATE")(index)
-                If last = value OrElse sw.ElapsedMilliseconds > 10000 Then Return last
-                Thread.Sleep(100)
-            Loop
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Try
-                Proc.Kill()
-                Proc.WaitForExit(5000)
-            Catch ex As Exception
-            End Try
-        End Sub
-    End Class
-
     ''' <summary>The next message holding name whose fields (from name on) pass the check (a file
     ''' frame carries no Chr(4) of its own, so it heads the message after it); all text received
     ''' before it comes back in before. Nothing on timeout.</summary>

@@ -18,7 +18,7 @@ Public Class SettingsTests
         Using am As New AirMouseHarness(New Dictionary(Of String, String) From {{"EmailAddress", ""}})
             Dim prompt = WaitWindow("Welcome to AirMouse. Please enter your e-mail address:")
             Click(WaitWindow("OK"))
-            Assert.True(Until(Function() Windows("AirMouse").Length = 2), "no refusal message")
+            Assert.True(Until(Function() ShownWindows("AirMouse").Length = 2), "no refusal message")
             Xdo("key Return")
             Click(prompt, 20, 48)
             Xdo("type me@example.com")
@@ -143,7 +143,7 @@ Public Class SettingsTests
             Click(WaitWindow("Action:"), 55, 5)
             Xdo("type F5")
             Click(Made("OK", False))
-            Assert.True(Until(Function() Windows("New Action").Length = 0))
+            Assert.True(Until(Function() ShownWindows("New Action").Length = 0))
             Click(WaitWindow("1:"), 45, 3)
             Xdo("type Refresh")
             Click(Made("OK", False))
@@ -219,49 +219,12 @@ Public Class SettingsTests
         End Using
     End Sub
 
-    Private Shared Function Xdo(arguments As String) As String
-        Dim info As New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p = Process.Start(info)
-            Dim output = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
-
-    ''' <summary>The shown X windows named exactly name.</summary>
-    Private Shared Function Windows(name As String) As String()
-        Return Xdo("search --onlyvisible --name ""^" & Text.RegularExpressions.Regex.Escape(name) & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-    End Function
-
-    Private Shared Function WaitWindow(name As String) As String
-        Dim found As String() = Nothing
-        If Not Until(Function()
-                         found = Windows(name)
-                         Return found.Length > 0
-                     End Function) Then Throw New TimeoutException("no window " & name)
-        Return found(0)
-    End Function
-
     ''' <summary>Of the shown windows named name, the one made first or last: X window ids grow as
     ''' the controls are created, in the order their forms add them.</summary>
     Private Shared Function Made(name As String, first As Boolean) As String
         WaitWindow(name)
-        Dim ids = Windows(name).OrderBy(Function(w) CLng(w))
+        Dim ids = ShownWindows(name).OrderBy(Function(w) CLng(w))
         Return If(first, ids.First(), ids.Last())
-    End Function
-
-    Private Shared Sub Click(window As String, Optional x As Integer = 10, Optional y As Integer = 10)
-        Xdo("mousemove --window " & window & " " & x & " " & y & " click 1")
-        Thread.Sleep(300)
-    End Sub
-
-    Private Shared Function Until(test As Func(Of Boolean), Optional timeoutMs As Integer = 20000) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        Do
-            If test() Then Return True
-            If sw.ElapsedMilliseconds > timeoutMs Then Return False
-            Thread.Sleep(200)
-        Loop
     End Function
 
 End Class
