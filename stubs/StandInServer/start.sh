@@ -23,6 +23,9 @@ if [ ! -f "$run/localhost.pfx" ]; then
         -out "$run/localhost.pfx" -passout pass:standin \
         -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1
 fi
+# Twice: every localhost certificate has the same store file name, so when an older one is trusted,
+# the first run's removal of it also deletes the new one; the second run adds it again.
+cert-sync --quiet --user "$run/localhost.crt" >/dev/null
 cert-sync --quiet --user "$run/localhost.crt" >/dev/null
 
 answers() { curl -s -o /dev/null --cacert "$run/localhost.crt" "https://localhost:$port/test/heartbeats"; }
