@@ -156,6 +156,32 @@ Public Class SettingsTests
         End Using
     End Sub
 
+    ''' <summary>Program Setup stores a chosen program's media keys (Yes): with that program in
+    ''' front, PROGRAMKEY PLAYPAUSE sends its Space.</summary>
+    <Fact>
+    Public Sub ProgramSetupAddsMediaKeysThatProgramKeySends()
+        Using am = Start(), app = Process.Start(New ProcessStartInfo("sleep", "600") With {.UseShellExecute = False})
+            Try
+                Dim exe = Path.Combine(am.TempDir, "sleep.exe")
+                File.WriteAllText(exe, "")
+                Click(WaitWindow("Program Setup"))
+                WaitWindow("Open", True)
+                Xdo("type " & exe)
+                Xdo("key Return")
+                Click(WaitWindow("Yes"))
+                Assert.True(Until(Function() Setting(am, "ProgramKeys").Contains("<KEY>sleep</KEY>")))
+                File.WriteAllText(am.DesktopFile, "1001," & app.Id & ",Player")
+                Using phone = am.ConnectPhone()
+                    Assert.Equal("MEDIA", phone.WaitFor("SWITCHMODE")(1))
+                    phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+                    Assert.NotNull(am.WaitForUser32("keybd_event 32 "))
+                End Using
+            Finally
+                app.Kill()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>Exit ends the program; the UAC helper's error path (no services on Mono) shows first.</summary>
     <Fact>
     Public Sub ExitEndsProgram()
