@@ -26,6 +26,11 @@ Public Class AirMouseHarness
     ''' <summary>The stand-in server's certificate (stubs/StandInServer/start.sh makes it).</summary>
     Public Shared ReadOnly StandInCert As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(New Uri(GetType(AirMouseHarness).Assembly.CodeBase).LocalPath), "..", "..", "..", "..", "..", "stubs", "StandInServer", "run", "localhost.crt"))
 
+    ''' <summary>As start-airmouse.sh runs it, AirMouse runs on a copy of the Mono runtime named
+    ''' AirMouse: Mono names another process after its runtime file, and the single-instance check
+    ''' looks for processes of that name.</summary>
+    Public Shared ReadOnly Runtime As String = Path.Combine(Path.GetTempPath(), "airmouse-bin", "AirMouse")
+
     Public ReadOnly Port As Integer
     Public ReadOnly TempDir As String
     Public ReadOnly HomeDir As String
@@ -61,7 +66,11 @@ Public Class AirMouseHarness
         End If
         writeUserConfig(values)
 
-        Dim info As New ProcessStartInfo("/bin/sh", "-c ""exec mono AirMouse.exe > '" & OutputFile & "' 2>&1""")
+        If Not File.Exists(Runtime) Then
+            Directory.CreateDirectory(Path.GetDirectoryName(Runtime))
+            Process.Start("/bin/sh", "-c ""cp $(readlink -f $(command -v mono)) '" & Runtime & "'""").WaitForExit()
+        End If
+        Dim info As New ProcessStartInfo("/bin/sh", "-c ""exec '" & Runtime & "' AirMouse.exe > '" & OutputFile & "' 2>&1""")
         info.UseShellExecute = False
         info.WorkingDirectory = Path.GetDirectoryName(ExePath)
         info.EnvironmentVariables("HOME") = HomeDir

@@ -103,4 +103,19 @@ Public Class ConnectionTests
         End Using
     End Sub
 
+    ''' <summary>A second AirMouse started while one runs exits at once (JOBS 1: a single instance).</summary>
+    <Fact>
+    Public Sub SecondInstanceExits()
+        Using am As New AirMouseHarness()
+            Dim info As New ProcessStartInfo(AirMouseHarness.Runtime, "AirMouse.exe") With {.UseShellExecute = False, .RedirectStandardOutput = True,
+                .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
+            info.EnvironmentVariables("HOME") = am.HomeDir
+            Using second = Process.Start(info)
+                Dim output = second.StandardOutput.ReadToEnd()
+                Assert.True(second.WaitForExit(30000))
+                Assert.Contains("An instance is already running", output)
+            End Using
+        End Using
+    End Sub
+
 End Class
