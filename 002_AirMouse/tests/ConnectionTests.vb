@@ -111,9 +111,10 @@ Public Class ConnectionTests
                 .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
             info.EnvironmentVariables("HOME") = am.HomeDir
             Using second = Process.Start(info)
-                Dim output = second.StandardOutput.ReadToEnd()
-                Assert.True(second.WaitForExit(30000))
-                Assert.Contains("An instance is already running", output)
+                Dim exited = second.WaitForExit(30000)
+                If Not exited Then second.Kill()
+                Assert.True(exited)
+                Assert.Contains("An instance is already running", second.StandardOutput.ReadToEnd())
             End Using
         End Using
     End Sub
