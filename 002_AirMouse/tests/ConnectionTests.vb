@@ -111,10 +111,11 @@ Public Class ConnectionTests
                 .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
             info.EnvironmentVariables("HOME") = am.HomeDir
             Using second = Process.Start(info)
+                Dim output = second.StandardOutput.ReadToEndAsync()
                 Dim exited = second.WaitForExit(30000)
                 If Not exited Then second.Kill()
                 Assert.True(exited)
-                Assert.Contains("An instance is already running", second.StandardOutput.ReadToEnd())
+                Assert.Contains("An instance is already running", output.Result)
             End Using
         End Using
     End Sub
