@@ -194,6 +194,28 @@ Public Class AirMouseHarness
         Loop
     End Function
 
+    ''' <summary>The logged calls of one name (mouse_event, keybd_event...), without the name.</summary>
+    Public Function User32Calls(name As String) As String()
+        Return User32Lines().Where(Function(l) l.StartsWith(name & " ")).Select(Function(l) l.Substring(name.Length + 1)).ToArray()
+    End Function
+
+    ''' <summary>Waits until count calls of that name are logged, then returns them.</summary>
+    Public Function WaitForUser32Calls(name As String, count As Integer, Optional timeoutMs As Integer = 10000) As String()
+        Dim sw = Stopwatch.StartNew()
+        While User32Calls(name).Length < count AndAlso sw.ElapsedMilliseconds < timeoutMs
+            Thread.Sleep(100)
+        End While
+        Return User32Calls(name)
+    End Function
+
+    ''' <summary>A TCP port free on this machine now.</summary>
+    Public Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
     ''' <summary>A phone on TCP that has sent CONNECT and got CONNECTED YES.</summary>
     Public Function ConnectPhone(Optional pass As String = "") As PhoneClient
         Dim phone = PhoneClient.Tcp(Port)
@@ -337,10 +359,7 @@ Public Class StandIn
     Public ReadOnly Proc As Process
 
     Public Sub New(exe As String, portVariable As String)
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Port = AirMouseHarness.FreePort()
         Dim info As New ProcessStartInfo("mono", exe) With {.UseShellExecute = False, .RedirectStandardOutput = True,
             .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
         info.EnvironmentVariables(portVariable) = Port.ToString()

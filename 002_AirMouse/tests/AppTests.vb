@@ -36,19 +36,6 @@ Public Class AppTests
         End Using
     End Sub
 
-    Private Shared Function keys(am As AirMouseHarness) As String()
-        Return am.User32Lines().Where(Function(l) l.StartsWith("keybd_event ")).Select(Function(l) l.Substring(12)).ToArray()
-    End Function
-
-    ''' <summary>Waits until count key events are logged, then returns them.</summary>
-    Private Shared Function waitForKeys(am As AirMouseHarness, count As Integer) As String()
-        Dim sw = Stopwatch.StartNew()
-        While keys(am).Length < count AndAlso sw.ElapsedMilliseconds < 20000
-            Thread.Sleep(100)
-        End While
-        Return keys(am)
-    End Function
-
     ''' <summary>A media map: on connect the phone gets SWITCHMODE MEDIA for the front program, its
     ''' icon and custom key names; PROGRAMKEY sends the mapped key; PROGRAMLIST lists the map.</summary>
     <Fact>
@@ -63,7 +50,7 @@ Public Class AppTests
                               Assert.NotEmpty(Convert.FromBase64String(icon(2)))
                               Assert.Equal("Shuffle", phone.WaitFor("MEDIACUSTOMKEYS")(1))
                               phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
-                              Assert.Equal({"32 0 0 0", "32 0 2 0"}, waitForKeys(am, 2))
+                              Assert.Equal({"32 0 0 0", "32 0 2 0"}, am.WaitForUser32Calls("keybd_event", 2, 20000))
                               phone.Send("PROGRAMLIST", "MEDIA")
                               Assert.Equal("/usr/bin/sleep" & EOU & "Player", phone.WaitFor("MANAGEDPROGRAMLIST")(1))
                           End Sub)
@@ -78,10 +65,10 @@ Public Class AppTests
         withFrontApp(map, Sub(am, phone, app)
                               Assert.Equal("WEB", phone.WaitFor("SWITCHMODE")(1))
                               phone.Send("PROGRAMKEY", "BROWSERNEWTAB", "", "")
-                              Assert.Equal({"17 0 0 0", "84 0 0 0", "84 0 2 0", "17 0 2 0"}, waitForKeys(am, 4))
+                              Assert.Equal({"17 0 0 0", "84 0 0 0", "84 0 2 0", "17 0 2 0"}, am.WaitForUser32Calls("keybd_event", 4, 20000))
                               phone.Send("WEBNAV", "NEXT")
                               Assert.Equal({"17 0 0 0", "76 0 0 0", "76 0 2 0", "17 0 2 0", "17 0 0 0", "86 0 0 0", "86 0 2 0", "17 0 2 0", "13 0 0 0", "13 0 2 0"},
-                                           waitForKeys(am, 14).Skip(4))
+                                           am.WaitForUser32Calls("keybd_event", 14, 20000).Skip(4))
                           End Sub)
     End Sub
 
@@ -102,10 +89,10 @@ Public Class AppTests
             Using am As New AirMouseHarness(bindings), phone = am.ConnectPhone()
                 Assert.Equal({"Refresh", "Prog", "Script", "4"}, phone.WaitFor("HOTKEYS").Skip(1))
                 phone.Send("HOTKEY", "HK1")
-                Assert.Equal({"17 0 0 0", "116 0 0 0", "116 0 2 0", "17 0 2 0"}, waitForKeys(am, 4))
+                Assert.Equal({"17 0 0 0", "116 0 0 0", "116 0 2 0", "17 0 2 0"}, am.WaitForUser32Calls("keybd_event", 4, 20000))
                 phone.Send("HOTKEY", "HK2")
                 phone.Send("HOTKEY", "HK3")
-                Assert.Equal({"120 0 0 0", "120 0 2 0"}, waitForKeys(am, 6).Skip(4))
+                Assert.Equal({"120 0 0 0", "120 0 2 0"}, am.WaitForUser32Calls("keybd_event", 6, 20000).Skip(4))
                 Assert.True(File.Exists(Path.Combine(dir, "ran")))
             End Using
         Finally
@@ -126,7 +113,7 @@ Public Class AppTests
                 Thread.Sleep(100)
             End While
             Assert.Contains("Script line 2: Type 'NoSuchType' is not defined.", am.Output())
-            Assert.Empty(keys(am))
+            Assert.Empty(am.User32Calls("keybd_event"))
         End Using
     End Sub
 

@@ -139,7 +139,7 @@ Public Class FilesTests
             File.WriteAllText(Path.Combine(am.HomeDir, "tool.sh"), "#!/bin/sh" & vbLf & "touch '" & marker & "'" & vbLf)
             Process.Start("chmod", "+x " & Path.Combine(am.HomeDir, "tool.sh")).WaitForExit()
             phone.Send("OPENFILE", "%HOME%/tool.sh")
-            Assert.True(waitUntil(Function() File.Exists(marker)))
+            Assert.True(Until(Function() File.Exists(marker), 10000))
         End Using
     End Sub
 
@@ -167,7 +167,7 @@ Public Class FilesTests
             desktopApp.SetText("held before")
             phone.Send("TEXT", "hello")
             Assert.NotNull(am.WaitForUser32("keybd_event 86 "))
-            Assert.True(waitUntil(Function() desktopApp.GetText() = ""))
+            Assert.True(Until(Function() desktopApp.GetText() = "", 10000))
 
             phone.Send("PLACEIMAGE", pngBase64(40, 30))
             Assert.StartsWith("Placed image in", phone.WaitFor("RECEIVEDFILE")(2))
@@ -208,15 +208,6 @@ Public Class FilesTests
             bmp.Save(ms, Imaging.ImageFormat.Png)
             Return Convert.ToBase64String(ms.ToArray())
         End Using
-    End Function
-
-    Private Shared Function waitUntil(condition As Func(Of Boolean), Optional timeoutMs As Integer = 10000) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        Do Until condition()
-            If sw.ElapsedMilliseconds > timeoutMs Then Return False
-            Thread.Sleep(100)
-        Loop
-        Return True
     End Function
 
     Private Function newFolder(name As String) As String

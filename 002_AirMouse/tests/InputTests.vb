@@ -6,20 +6,6 @@ Imports System.Threading
 ''' </summary>
 Public Class InputTests
 
-    ''' <summary>The mouse_event or keybd_event lines logged so far, without their names.</summary>
-    Private Shared Function calls(am As AirMouseHarness, name As String) As String()
-        Return am.User32Lines().Where(Function(l) l.StartsWith(name & " ")).Select(Function(l) l.Substring(name.Length + 1)).ToArray()
-    End Function
-
-    ''' <summary>Waits until count such lines are logged, then returns them.</summary>
-    Private Shared Function waitForCalls(am As AirMouseHarness, name As String, count As Integer) As String()
-        Dim sw = Stopwatch.StartNew()
-        While calls(am, name).Length < count AndAlso sw.ElapsedMilliseconds < 10000
-            Thread.Sleep(100)
-        End While
-        Return calls(am, name)
-    End Function
-
     Private Shared Function waitForPointerAt(p As Drawing.Point) As Drawing.Point
         Dim sw = Stopwatch.StartNew()
         While Windows.Forms.Cursor.Position <> p AndAlso sw.ElapsedMilliseconds < 5000
@@ -52,12 +38,12 @@ Public Class InputTests
     Public Sub TapsClicksAndScrollsReachDesktop()
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             phone.Send("TAP")
-            Assert.Equal({"2 0 0 0 0", "4 0 0 0 0"}, waitForCalls(am, "mouse_event", 2))
+            Assert.Equal({"2 0 0 0 0", "4 0 0 0 0"}, am.WaitForUser32Calls("mouse_event", 2))
             phone.SendRaw("TAP" & Chr(4) & "TAP" & Chr(4))
             phone.Send("CLICK", "right", "click", "1")
             phone.Send("SCROLL", "2", "3")
             Assert.Equal({"2 0 0 0 0", "4 0 0 0 0", "2 0 0 0 0", "4 0 0 0 0", "2 0 0 0 0", "4 0 0 0 0",
-                          "8 0 0 0 0", "16 0 0 0 0", "2048 0 0 15 0", "4096 0 0 10 0"}, waitForCalls(am, "mouse_event", 10))
+                          "8 0 0 0 0", "16 0 0 0 0", "2048 0 0 15 0", "4096 0 0 10 0"}, am.WaitForUser32Calls("mouse_event", 10))
         End Using
     End Sub
 
@@ -67,7 +53,7 @@ Public Class InputTests
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             phone.Send("KEY", "c", "CTRL")
             phone.Send("KEY", "VOLUP", "")
-            Assert.Equal({"17 0 0 0", "67 0 0 0", "67 0 2 0", "17 0 2 0", "175 0 0 0", "175 0 2 0"}, waitForCalls(am, "keybd_event", 6))
+            Assert.Equal({"17 0 0 0", "67 0 0 0", "67 0 2 0", "17 0 2 0", "175 0 0 0", "175 0 2 0"}, am.WaitForUser32Calls("keybd_event", 6))
         End Using
     End Sub
 
@@ -77,13 +63,13 @@ Public Class InputTests
     Public Sub IncomingCallMutesThenUnmutes()
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             phone.Send("KEY", "VOLMUTE", "ALT")
-            Assert.Matches("^(-?\d+) 793 \1 524288$", waitForCalls(am, "SendMessage", 1).Single())
+            Assert.Matches("^(-?\d+) 793 \1 524288$", am.WaitForUser32Calls("SendMessage", 1).Single())
             Assert.True(notificationShown())
             phone.Send("KEY", "VOLMUTE", "ALT+CTRL")
-            Dim sent = waitForCalls(am, "SendMessage", 2)
+            Dim sent = am.WaitForUser32Calls("SendMessage", 2)
             Assert.Equal(2, sent.Length)
             Assert.Equal(sent(0), sent(1))
-            Assert.Empty(calls(am, "keybd_event"))
+            Assert.Empty(am.User32Calls("keybd_event"))
         End Using
     End Sub
 
@@ -102,7 +88,7 @@ Public Class InputTests
                 Assert.Equal("0", itunes.ask("STATE")(0))
                 phone.Send("KEY", "VOLMUTE", "ALT+CTRL")
                 Assert.Equal("1", itunes.waitForState(0, "1"))
-                Assert.DoesNotContain(calls(am, "SendMessage"), Function(c) c.Contains(" 793 "))
+                Assert.DoesNotContain(am.User32Calls("SendMessage"), Function(c) c.Contains(" 793 "))
             End Using
         End Using
     End Sub
@@ -113,9 +99,9 @@ Public Class InputTests
         Using am As New AirMouseHarness()
             Using phone = am.ConnectPhone()
                 phone.Send("CLICK", "left", "down", "1")
-                Assert.Equal({"2 0 0 0 0"}, waitForCalls(am, "mouse_event", 1))
+                Assert.Equal({"2 0 0 0 0"}, am.WaitForUser32Calls("mouse_event", 1))
             End Using
-            Assert.Equal({"2 0 0 0 0", "4 0 0 0 0"}, waitForCalls(am, "mouse_event", 2))
+            Assert.Equal({"2 0 0 0 0", "4 0 0 0 0"}, am.WaitForUser32Calls("mouse_event", 2))
         End Using
     End Sub
 

@@ -31,7 +31,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub ApplyStoresChangedPortAndServerListensOnIt()
         Using am = Start()
-            Dim newPort = FreePort()
+            Dim newPort = AirMouseHarness.FreePort()
             Click(WaitWindow("Port:"), 50, 5)
             Xdo("key End BackSpace BackSpace BackSpace BackSpace BackSpace")
             Xdo("type " & newPort.ToString().Insert(2, "x"))
@@ -111,7 +111,7 @@ Public Class SettingsTests
                 Api("/test/version", "{""version"":""1.0.0.0""}")
             End Try
         End Using
-        Using am = Start(New Dictionary(Of String, String) From {{"ServerAppUrl", "localhost:" & FreePort() & "/app"}})
+        Using am = Start(New Dictionary(Of String, String) From {{"ServerAppUrl", "localhost:" & AirMouseHarness.FreePort() & "/app"}})
             Assert.True(Until(Function() am.Output().Contains("Update check: The update server could not be reached.")))
             Menu(5)
             WaitWindow("Check For Updates")
@@ -229,13 +229,6 @@ Public Class SettingsTests
         Xdo("key " & String.Join(" ", Enumerable.Repeat("Down", item)) & " Return")
         Thread.Sleep(500)
     End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
 
     ''' <summary>POSTs JSON to the stand-in server's test calls.</summary>
     Private Shared Sub Api(path As String, json As String)
