@@ -1,5 +1,3 @@
-Imports System.IO
-
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
@@ -42,15 +40,11 @@ Partial Public Class frmMain
     Private Sub stopClipboardMonitoring()
     End Sub
 
-    ''' <summary>The image as JPEG bytes, at the quality sendJpgImageToClient uses.</summary>
+    ''' <summary>The image as JPEG bytes, through ImageMod as the album art goes.</summary>
     Private Function getImageJpgData(img As Image) As Byte()
-        Dim encoder As Imaging.ImageCodecInfo = Imaging.ImageCodecInfo.GetImageEncoders().First(Function(e) e.MimeType = "image/jpeg")
-        Dim params As New Imaging.EncoderParameters(1)
-        params.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, 90L)
-        Using stream As New MemoryStream
-            img.Save(stream, encoder, params)
-            Return stream.ToArray()
-        End Using
+        Dim data As Byte() = Nothing
+        ImageMod.setJPEGDataFromImage(img, data)
+        Return data
     End Function
 
 End Class
