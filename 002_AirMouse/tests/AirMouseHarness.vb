@@ -38,14 +38,16 @@ Public Class AirMouseHarness
     Public ReadOnly DesktopFile As String
     Public ReadOnly OutputFile As String
     Private proc As Process
+    Private startInfo As ProcessStartInfo
 
     ''' <summary>settings: user settings by name, over the defaults below. desktop: the lines of
     ''' AIRMOUSE_DESKTOP ("handle,pid,title", foreground first). env: more environment variables
     ''' (e.g. the stand-in players' ports). standIn: the stand-in server's certificate is trusted in
-    ''' the fresh HOME, and an xdg-open first on PATH fetches the page it is given, as a browser would.</summary>
-    Public Sub New(Optional settings As IDictionary(Of String, String) = Nothing, Optional desktop As String = "", Optional env As IDictionary(Of String, String) = Nothing, Optional standIn As Boolean = False)
+    ''' the fresh HOME, and an xdg-open first on PATH fetches the page it is given, as a browser would.
+    ''' noConfig: no user.config is seeded (settings is ignored); AirMouse listens on its default port.</summary>
+    Public Sub New(Optional settings As IDictionary(Of String, String) = Nothing, Optional desktop As String = "", Optional env As IDictionary(Of String, String) = Nothing, Optional standIn As Boolean = False, Optional noConfig As Boolean = False)
         If Not File.Exists(ExePath) Then Throw New FileNotFoundException("AirMouse.exe not built", ExePath)
-        Port = freePortPair()
+        Port = If(noConfig, 9099, freePortPair())
         TempDir = Path.Combine(Path.GetTempPath(), "airmouse-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         HomeDir = Path.Combine(TempDir, "home")
         User32Log = Path.Combine(TempDir, "user32.log")
@@ -64,7 +66,7 @@ Public Class AirMouseHarness
                 values(kv.Key) = kv.Value
             Next
         End If
-        writeUserConfig(values)
+        If Not noConfig Then writeUserConfig(values)
 
         If Not File.Exists(Runtime) Then
             Directory.CreateDirectory(Path.GetDirectoryName(Runtime))
@@ -95,8 +97,20 @@ Public Class AirMouseHarness
                 info.EnvironmentVariables(kv.Key) = kv.Value
             Next
         End If
+        startInfo = info
         proc = Process.Start(info)
+        waitListening()
+    End Sub
 
+    ''' <summary>Starts the program again in the same HOME (killed first if it still runs).</summary>
+    Public Sub Restart()
+        If Not proc.HasExited Then proc.Kill()
+        proc.WaitForExit(10000)
+        proc = Process.Start(startInfo)
+        waitListening()
+    End Sub
+
+    Private Sub waitListening()
         Dim sw = Stopwatch.StartNew()
         While Not listening()
             If proc.HasExited Then Throw New Exception("AirMouse exited: " & Output())

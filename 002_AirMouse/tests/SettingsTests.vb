@@ -1,4 +1,5 @@
 Imports System.Net
+Imports System.Net.NetworkInformation
 Imports System.Net.Sockets
 Imports System.Threading
 Imports System.Xml.Linq
@@ -13,9 +14,11 @@ Public Class SettingsTests
 
     Private Shared ReadOnly StandIn As String = "https://localhost:" & If(Environment.GetEnvironmentVariable("STANDIN_PORT"), "8443")
 
+    ''' <summary>On a fresh HOME (no user.config): the e-mail is asked for, then Exit; the next start
+    ''' keeps the defaults the first one never changed (its update check reaches the server).</summary>
     <Fact>
     Public Sub FirstRunRefusesEmptyEmailAndStoresGivenOne()
-        Using am As New AirMouseHarness(New Dictionary(Of String, String) From {{"EmailAddress", ""}})
+        Using am As New AirMouseHarness(standIn:=True, noConfig:=True)
             Dim prompt = WaitWindow("Welcome to AirMouse. Please enter your e-mail address:")
             Click(WaitWindow("OK"))
             Assert.True(Until(Function() ShownWindows("AirMouse").Length = 2), "no refusal message")
@@ -24,6 +27,11 @@ Public Class SettingsTests
             Xdo("type me@example.com")
             Xdo("key Return")
             Assert.True(Until(Function() Setting(am, "EmailAddress") = "me@example.com"))
+            Click(WaitWindow("Not Now"))
+            Menu(6)
+            am.Restart()
+            Assert.True(Until(Function() am.Output().Contains("Update check: ")))
+            Assert.Contains("Update check: This is the latest version", am.Output())
         End Using
     End Sub
 
@@ -50,6 +58,33 @@ Public Class SettingsTests
                 phone.Send("CONNECT", "", "5")
                 Assert.Equal("YES", phone.WaitFor("CONNECTED")(1))
             End Using
+        End Using
+    End Sub
+
+    ''' <summary>The IP list holds this machine's addresses: the first, picked instead of "Listen on
+    ''' any" and applied, is saved, and the server answers after a restart.</summary>
+    <Fact>
+    Public Sub ListedAddressAppliedIsSavedAndServerRuns()
+        Using am = Start()
+            Click(WaitWindow("Listen on any"), 6, 9)
+            Dim ipLabel = WaitWindow("IP:")
+            Click(ipLabel, 90, 5)
+            Click(ipLabel, 60, 22)
+            Click(WaitWindow("Apply"))
+            Assert.True(Until(Function() Setting(am, "UseIP") <> "0"))
+            Dim own = NetworkInterface.GetAllNetworkInterfaces().SelectMany(Function(n) n.GetIPProperties().UnicastAddresses).Select(Function(u) u.Address.ToString())
+            Assert.Contains(Setting(am, "UseIP"), own)
+            am.Restart()
+            am.ConnectPhone().Dispose()
+        End Using
+    End Sub
+
+    ''' <summary>The Name label shows the name the phone gets in CONNECTED.</summary>
+    <Fact>
+    Public Sub NameLabelShowsNameSentOnConnect()
+        Using am = Start(), phone = PhoneClient.Tcp(am.Port)
+            phone.Send("CONNECT", "", "5")
+            WaitWindow(phone.WaitFor("CONNECTED")(3))
         End Using
     End Sub
 
