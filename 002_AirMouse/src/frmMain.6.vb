@@ -90,9 +90,8 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The address chosen in the settings (UseIP); with "Listen on any" (UseIP "0") the first IPv4
-    ''' address of this machine's interfaces that are up, loopback last. Nothing when UseIP is not an
-    ''' address.
+    ''' The address chosen in the settings (UseIP); with "Listen on any" (UseIP "0") the first of
+    ''' getLocalIPs. Nothing when UseIP is not an address.
     ''' </summary>
     Private Function getLocalIP() As IPAddress
         If My.Settings.UseIP <> "0" Then
@@ -100,14 +99,23 @@ Partial Public Class frmMain
             If IPAddress.TryParse(My.Settings.UseIP, chosen) Then Return chosen
             Return Nothing
         End If
+        Return getLocalIPs()(0)
+    End Function
+
+    ''' <summary>
+    ''' The IPv4 addresses of this machine's interfaces that are up, loopback last.
+    ''' </summary>
+    Private Function getLocalIPs() As List(Of IPAddress)
+        Dim addresses As New List(Of IPAddress)
         For Each nic As NetworkInterface In NetworkInterface.GetAllNetworkInterfaces()
             If nic.OperationalStatus = OperationalStatus.Up AndAlso nic.NetworkInterfaceType <> NetworkInterfaceType.Loopback Then
                 For Each unicast In nic.GetIPProperties().UnicastAddresses
-                    If unicast.Address.AddressFamily = AddressFamily.InterNetwork Then Return unicast.Address
+                    If unicast.Address.AddressFamily = AddressFamily.InterNetwork Then addresses.Add(unicast.Address)
                 Next
             End If
         Next
-        Return IPAddress.Loopback
+        addresses.Add(IPAddress.Loopback)
+        Return addresses
     End Function
 
     ''' <summary>

@@ -73,6 +73,10 @@ Partial Public Class frmMain
         allowedIPs = New HashMap()
 
         lblVersion.Text = FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileVersion.ToString()
+        lblName.Text = System.Environment.MachineName
+        For Each address As System.Net.IPAddress In getLocalIPs()
+            cmbIP.Items.Add(address.ToString())
+        Next
 
         globalX = -1
         globalY = -1
@@ -244,6 +248,7 @@ Partial Public Class frmMain
                 chkIPAll.Checked = True
             Else
                 chkIPAll.Checked = False
+                cmbIP.SelectedItem = My.Settings.UseIP
             End If
 
 

@@ -82,14 +82,15 @@ Public Class AppTests
         File.WriteAllText(program, "#!/bin/sh" & vbLf & "touch '" & dir & "/ran'" & vbLf)
         Process.Start("chmod", "+x " & program).WaitForExit()
         Dim bindings As New Dictionary(Of String, String) From {{"FunctionKeys", table(
-            {"KEY", "HK1", "Name", "Refresh", "isProgram", "False", "KeyString", "Control+F5"},
+            {"KEY", "HK1", "Name", "Refresh", "isProgram", "False", "KeyString", "Control+C"},
             {"KEY", "HK2", "Name", "Prog", "isProgram", "True", "ProgramString", program},
             {"KEY", "HK3", "Name", "Script", "isProgram", "False", "KeyString", SCRIPT_TAG & "Dim k = ""F"" & (4 + 5)" & vbCrLf & "KeyboardController.sendFromattedKeys(k)"})}}
         Try
             Using am As New AirMouseHarness(bindings), phone = am.ConnectPhone()
                 Assert.Equal({"Refresh", "Prog", "Script", "4"}, phone.WaitFor("HOTKEYS").Skip(1))
                 phone.Send("HOTKEY", "HK1")
-                Assert.Equal({"17 0 0 0", "116 0 0 0", "116 0 2 0", "17 0 2 0"}, am.WaitForUser32Calls("keybd_event", 4, 20000))
+                ' A key string's letter is its key: no Shift.
+                Assert.Equal({"17 0 0 0", "67 0 0 0", "67 0 2 0", "17 0 2 0"}, am.WaitForUser32Calls("keybd_event", 4, 20000))
                 phone.Send("HOTKEY", "HK2")
                 phone.Send("HOTKEY", "HK3")
                 Assert.Equal({"120 0 0 0", "120 0 2 0"}, am.WaitForUser32Calls("keybd_event", 6, 20000).Skip(4))

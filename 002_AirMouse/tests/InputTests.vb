@@ -47,13 +47,16 @@ Public Class InputTests
         End Using
     End Sub
 
-    ''' <summary>A key goes down and up inside its held modifiers; VOLUP is the volume-up key.</summary>
+    ''' <summary>A key goes down and up inside its held modifiers; a typed capital adds Shift; VOLUP
+    ''' is the volume-up key.</summary>
     <Fact>
     Public Sub KeysWithModifiersAndVolume()
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
             phone.Send("KEY", "c", "CTRL")
+            phone.Send("KEY", "A", "")
             phone.Send("KEY", "VOLUP", "")
-            Assert.Equal({"17 0 0 0", "67 0 0 0", "67 0 2 0", "17 0 2 0", "175 0 0 0", "175 0 2 0"}, am.WaitForUser32Calls("keybd_event", 6))
+            Assert.Equal({"17 0 0 0", "67 0 0 0", "67 0 2 0", "17 0 2 0", "16 0 0 0", "65 0 0 0", "65 0 2 0", "16 0 2 0",
+                          "175 0 0 0", "175 0 2 0"}, am.WaitForUser32Calls("keybd_event", 10))
         End Using
     End Sub
 
