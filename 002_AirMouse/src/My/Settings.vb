@@ -4,8 +4,8 @@ Namespace My
 
         ''' <summary>
         ''' Mono's settings provider writes a setting still on its default as empty text, which the
-        ''' next start reads instead of the default: each such setting, read or not, takes its default as
-        ''' a value before it is written.
+        ''' next start reads instead of the default: each such setting, read or not, takes its
+        ''' default as a value before it is written.
         ''' </summary>
         Private Sub MySettings_SettingsSaving(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles MyBase.SettingsSaving
             For Each value As System.Configuration.SettingsPropertyValue In PropertyValues
