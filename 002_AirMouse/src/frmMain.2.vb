@@ -463,6 +463,7 @@ Partial Public Class frmMain
         Try
 
 
+            If UDPlistener IsNot Nothing Then UDPlistener.Close()
             UDPlistener = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
 
             UDPlistener.Bind(New IPEndPoint(IPAddress.Any, CInt(localPort + 1)))
@@ -498,10 +499,10 @@ Partial Public Class frmMain
 
             ' Set the variable to hold the sender's information.
             Dim senderRemote As EndPoint = remoteEP
-            UDPlistener.EndReceiveFrom(ar, senderRemote)
+            Dim received As Integer = UDPlistener.EndReceiveFrom(ar, senderRemote)
 
             Dim receiveBuf As Byte() = CType(ar.AsyncState, Byte())
-            Dim data As String = Encoding.ASCII.GetString(receiveBuf, 0, receiveBuf.Length).TrimEnd(Chr(0))
+            Dim data As String = Encoding.ASCII.GetString(receiveBuf, 0, received).TrimEnd(Chr(0))
 
 
             If strLeft(data, 7) = "PINGUDP" Then
@@ -514,11 +515,11 @@ Partial Public Class frmMain
                 processCommand(data)
             End If
 
-            ' Restart Listening for another UDP message  
-            StartUDPReceive()
-
         Catch ex As Exception
 
+        Finally
+            ' Restart Listening for another UDP message
+            StartUDPReceive()
         End Try
     End Sub
     Public Sub sendUDPMessage(handler As System.Net.Sockets.Socket, message As String)
@@ -530,7 +531,7 @@ Partial Public Class frmMain
         Dim byteData As Byte() = Encoding.ASCII.GetBytes(data)
 
         ' Begin sending the data to the remote device. 
-        handler.BeginSend(byteData, 0, byteData.Length, SocketFlags.None, New AsyncCallback(AddressOf UDPSendComplete), Nothing)
+        handler.BeginSend(byteData, 0, byteData.Length, SocketFlags.None, New AsyncCallback(AddressOf UDPSendComplete), handler)
 
     End Sub
 
@@ -539,7 +540,12 @@ Partial Public Class frmMain
         Try
             ' Complete sending the data to the remote device. 
 
-            Dim bytesSent As Integer = UDPlistener.EndSend(ar)
+            ' sendUDPData passes its socket; the ping reply was sent with SendTo on the listener.
+            If TypeOf ar.AsyncState Is Socket Then
+                CType(ar.AsyncState, Socket).EndSend(ar)
+            Else
+                UDPlistener.EndSendTo(ar)
+            End If
 
         Catch ex As Exception
 
@@ -587,7 +593,7 @@ Partial Public Class frmMain
         theImage.Save(stream, encoder, params)
         Dim fsize = stream.Length
 
-        Dim bytes(fsize) As Byte
+        Dim bytes(fsize - 1) As Byte
         stream.Position = 0
         stream.Read(bytes, 0, fsize)
 

@@ -72,6 +72,7 @@ Partial Public Class frmMain
                     postMouseEvent(2, "ctrl")
                     postMouseEvent(4, "ctrl")
                 End If
+                isFixedKey = True
             ElseIf keyString = "BROWSERNEWWINDOW" Then
                 If WinAPIMod.getCursorType() <> Cursors.Hand Then
                     sendKey(0, "n", "CTRL")
@@ -79,6 +80,7 @@ Partial Public Class frmMain
                     postMouseEvent(2, "shift")
                     postMouseEvent(4, "shift")
                 End If
+                isFixedKey = True
             End If
         End If
     End Function
@@ -100,7 +102,7 @@ Partial Public Class frmMain
         Else
             searchWords = "['prev', 'newer', 'back']"
         End If
-        Dim linkScript As String = spaces & "javascript:(function(){var x,n,nD,z,i,j;var k1=" & searchWords & ";function htmlEscape(s){s=s.replace(/&/g,'&amp;');s=s.replace(/>/g,'&gt;');s=s.replace(/</g,'&lt;');return s}function attrQuoteEscape(s){s=s.replace(/&/g,'&amp;');s=s.replace(/" & """" & "/g,'&quot;');return s}n=0;var found;z=document.links;for(i=0;i<z.length;++i){for(j=0;j<k1.length;++j){x=k1[j];if((z[i].innerHTML&&z[i].innerHTML.toLowerCase().indexOf(x)!=-1)||z[i].href.toLowerCase().indexOf(x)!=-1){found=z[i].href}}}if(found!=''){window.location=found}})();"
+        Dim linkScript As String = spaces & "javascript:(function(){var x,n,nD,z,i,j;var k1=" & searchWords & ";function htmlEscape(s){s=s.replace(/&/g,'&amp;');s=s.replace(/>/g,'&gt;');s=s.replace(/</g,'&lt;');return s}function attrQuoteEscape(s){s=s.replace(/&/g,'&amp;');s=s.replace(/" & """" & "/g,'&quot;');return s}n=0;var found='';z=document.links;for(i=0;i<z.length;++i){for(j=0;j<k1.length;++j){x=k1[j];if((z[i].innerHTML&&z[i].innerHTML.toLowerCase().indexOf(x)!=-1)||z[i].href.toLowerCase().indexOf(x)!=-1){found=z[i].href}}}if(found!=''){window.location=found}})();"
 
         Clipboard.SetDataObject(linkScript)
         sendKey(-1, "l", "CTRL")
@@ -242,9 +244,10 @@ Partial Public Class frmMain
             Else
                 dtpNow = System.DateTime.Now.TimeOfDay
                 dtpElapsed = dtpNow - lastServicePublishTime
-                ' Minutes is the minutes component of the span, not the total: 4 min 10 s gives 4
-                ' and republishes, 3 min 59 s gives 3 and waits.
-                If dtpElapsed.Minutes > 3 Then
+                ' A span across midnight is negative: a day is added. 4 min 10 s republishes, 3 min
+                ' 59 s waits.
+                If dtpElapsed.Ticks < 0 Then dtpElapsed = dtpElapsed.Add(TimeSpan.FromDays(1))
+                If dtpElapsed.TotalMinutes > 3 Then
                     startPublish()
                 End If
             End If

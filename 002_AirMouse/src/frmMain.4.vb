@@ -143,6 +143,7 @@ Partial Public Class frmMain
             ' nothing.
             If (.StPosX <> .EnPosX) And (.StPosY <> .EnPosY) Then
                 Dim gBitCopy = New Bitmap(Math.Abs(.StPosX - .EnPosX), Math.Abs(.StPosY - .EnPosY))
+                BitG.Dispose()
                 BitG = Graphics.FromImage(gBitCopy)
                 ' Negative top-left offset moves the selected corner to the origin. Example: a
                 ' drag from (300,200) to (100,50) gives a 200x150 bitmap drawn at (-100,-50).
@@ -168,6 +169,7 @@ Partial Public Class frmMain
         Dim documentControl As System.Windows.Automation.PropertyCondition = New System.Windows.Automation.PropertyCondition(System.Windows.Automation.AutomationElement.ControlTypeProperty, System.Windows.Automation.ControlType.Document)
 
         Dim textControl As System.Windows.Automation.AutomationElement = target.FindFirst(System.Windows.Automation.TreeScope.Descendants, documentControl)
+        If textControl Is Nothing Then Return Nothing
 
         Dim textPattern As System.Windows.Automation.TextPattern = CType(textControl.GetCurrentPattern(System.Windows.Automation.TextPattern.Pattern), System.Windows.Automation.TextPattern)
 
@@ -273,12 +275,14 @@ Partial Public Class frmMain
         sendKey(-1, "v", "CTRL")
         Thread.Sleep(100)
 
+        ' Text the clipboard held before is put back, unseen by the clipboard poll; else it ends
+        ' empty.
         If previousClipboardText <> "" Then
-
+            applicationManager.ignoreClipboardText(previousClipboardText)
+            Clipboard.SetText(previousClipboardText)
+        Else
+            Clipboard.Clear()
         End If
-
-        ' The clipboard always ends empty, whatever it held before.
-        Clipboard.Clear()
     End Sub
 
     Private Sub placeImageBase64String(imageString As String)
@@ -345,11 +349,13 @@ Partial Public Class frmMain
                 Thread.Sleep(100)
 
 
-                If previousClipboardImage IsNot Nothing Then
-
-                End If
                 Try
-                    Clipboard.Clear()
+                    If previousClipboardImage IsNot Nothing Then
+                        applicationManager.ignoreClipboardImage(previousClipboardImage)
+                        Clipboard.SetImage(previousClipboardImage)
+                    Else
+                        Clipboard.Clear()
+                    End If
                 Catch ex As Exception
                 End Try
 

@@ -86,6 +86,7 @@ Partial Public Class frmMain
         Public Shared Sub SendKey(ByVal key As Keys)
             'Virtual Key Codes are a list of all the keys on the keyboard and can be found on the MSDN website
             Keyboard.keybd_event(CByte(key), 0, 0, 0)
+            Keyboard.keybd_event(CByte(key), 0, 2, 0)
         End Sub
 
     End Class

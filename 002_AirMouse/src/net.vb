@@ -23,11 +23,11 @@ Module net
             MyWebClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
 
 
-            ' Characters outside ASCII are sent as "?". The reply is also decoded as ASCII.
-            Dim BA_PostData As Byte() = System.Text.Encoding.ASCII.GetBytes(PostData)
+            ' The data is sent as UTF-8, and the reply is decoded as UTF-8.
+            Dim BA_PostData As Byte() = System.Text.Encoding.UTF8.GetBytes(PostData)
             ' Send the data and get back the bytes of the response
             Dim BA_ReturnData As Byte() = MyWebClient.UploadData(URL, "POST", BA_PostData)
-            ReturnString = System.Text.Encoding.ASCII.GetString(BA_ReturnData)
+            ReturnString = System.Text.Encoding.UTF8.GetString(BA_ReturnData)
 
         Catch ex As Exception
         End Try
@@ -55,7 +55,7 @@ Module net
 
         If ContentType <> "" Then
             WebReq.ContentType = ContentType
-            WebReq.ContentLength = PostData.Length
+            WebReq.ContentLength = Encoding.UTF8.GetByteCount(PostData)
             ' The 800 ms timeout is only set when a content type is given.
             WebReq.Timeout = 800
         End If
@@ -68,6 +68,7 @@ Module net
                 Writer.Write(PostData)
                 Writer.Close()
             Catch ex As Exception
+                Return ReturnString
             Finally
 
             End Try
@@ -84,6 +85,7 @@ Module net
             Reader.Close()
 
         Catch WebEx As WebException
+            If WebEx.Response IsNot Nothing Then WebEx.Response.Close()
         Finally
 
         End Try
@@ -106,7 +108,7 @@ Module net
     Private Function parseResponse(Response As String) As HashMap
         debugPrint(Response)
 
-        Dim linesCSV() As String = Split(Response, vbLf)
+        Dim linesCSV() As String = Split(Replace(Response, vbCr, ""), vbLf)
 
         Dim result As New HashMap
         Dim i As Integer

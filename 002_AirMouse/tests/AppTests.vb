@@ -56,12 +56,12 @@ Public Class AppTests
                           End Sub)
     End Sub
 
-    ''' <summary>A web map: BROWSERNEWTAB sends Ctrl+T (no link under the pointer); WEBNAV pastes the
-    ''' link script into the address bar: Ctrl+L, Ctrl+V, Enter.</summary>
+    ''' <summary>A web map: BROWSERNEWTAB sends Ctrl+T (no link under the pointer) once, though the
+    ''' map has it too; WEBNAV pastes the link script into the address bar: Ctrl+L, Ctrl+V, Enter.</summary>
     <Fact>
     Public Sub BrowserNewTabAndWebNavigationSendTheirKeys()
         Dim map As New Dictionary(Of String, String) From {{"ProgramKeys", table(
-            {"KEY", "sleep", "TYPE", "WEB", "BROWSERBACK", "Alt+Left", "PATH", "/usr/bin/sleep", "DESCRIPTION", "Browser"})}}
+            {"KEY", "sleep", "TYPE", "WEB", "BROWSERBACK", "Alt+Left", "BROWSERNEWTAB", "Control+T", "PATH", "/usr/bin/sleep", "DESCRIPTION", "Browser"})}}
         withFrontApp(map, Sub(am, phone, app)
                               Assert.Equal("WEB", phone.WaitFor("SWITCHMODE")(1))
                               phone.Send("PROGRAMKEY", "BROWSERNEWTAB", "", "")

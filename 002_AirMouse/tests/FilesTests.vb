@@ -158,15 +158,18 @@ Public Class FilesTests
     End Sub
 
     ''' <summary>TEXT and PLACEIMAGE are put on the clipboard and pasted with Ctrl+V into the front
-    ''' program; the clipboard ends empty. (Nothing else owns the clipboard: Mono's X clipboard
-    ''' reads from two threads at once, here the paste and AirMouse's poll, can lose the answer.)</summary>
+    ''' program; the text the clipboard held comes back, and with none it ends empty.</summary>
     <Fact>
     Public Sub TextAndImagePastedThroughClipboard()
         Dim desktopApp = desktopClipboard.Value
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
+            desktopApp.SetText("held on the desktop")
             phone.Send("TEXT", "hello")
             Assert.NotNull(am.WaitForUser32("keybd_event 86 "))
-            Assert.True(Until(Function() desktopApp.GetText() = "", 10000))
+            ' The desktop may still read its own text at first: what stands after the paste is asked.
+            Thread.Sleep(2000)
+            Assert.Equal("held on the desktop", desktopApp.GetText())
+            desktopApp.Release()
 
             phone.Send("PLACEIMAGE", pngBase64(40, 30))
             Assert.StartsWith("Placed image in", phone.WaitFor("RECEIVEDFILE")(2))
