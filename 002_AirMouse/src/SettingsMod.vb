@@ -246,6 +246,8 @@ Module SettingsMod
                     lastUpdateDate = remote.Item("ModifiedDate")
                 End If
 errCode:
+                ' Ends the handling of any error above, so the next remote's bad date is caught too.
+                On Error GoTo -1
             End While
             My.Settings.Item("LastRemoteUpdateDate") = lastUpdateDate
             My.Settings.Save()
@@ -254,7 +256,7 @@ errCode:
     End Sub
     Public Sub loadSavedCustomRemotes()
 
-        Dim setsPath As String = "C:\Users\Renvania\Documents\Development\Code\Fun\AirMouse\Custom Remotes"
+        Dim setsPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "AirMouse", "Custom Remotes")
         ' Dir returns "" when the folder does not exist.
         Dim workableDirectory = Dir(setsPath, FileAttribute.Directory)
         'Check If data directory exists

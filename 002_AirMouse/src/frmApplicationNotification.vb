@@ -49,6 +49,9 @@ Public Class frmApplicationNotification
         FormShape.CloseFigure()
 
         newRegion = New Region(FormShape)
+        FormShape.Dispose()
+        Dim oldRegion As Region = Me.Region
         Me.Region = newRegion
+        If oldRegion IsNot Nothing Then oldRegion.Dispose()
     End Sub
 End Class

@@ -175,7 +175,7 @@ Public Class frmHotKeys
                     tempHM.setValue("ProgramString", "", True)
                     tempHM.setValue("KeyString", keystring, True)
                 End If
-                mySettings.Add(tag, tempHM)
+                mySettings.Add(tag.ToLower, tempHM)
             End If
         End If
 

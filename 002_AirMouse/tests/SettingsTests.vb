@@ -163,6 +163,12 @@ Public Class SettingsTests
                 Assert.Contains("<KEY>tunes</KEY>", Setting(am, "ProgramKeysManaged"))
                 Assert.Contains("<Active>True</Active>", Setting(am, "ProgramKeysManaged"))
                 Assert.Equal("2024-03-04", Setting(am, "LastRemoteUpdateDate"))
+                ' Two remotes whose ModifiedDate does not parse are stored too; the date is the one that parses.
+                Api("/test/remotes", "[{""KEY"":""A"",""PID"":""8"",""ModifiedDate"":""soon""},{""KEY"":""B"",""PID"":""9"",""ModifiedDate"":""later""},{""KEY"":""C"",""PID"":""10"",""ModifiedDate"":""2024-05-06""}]")
+                phone.Send("CHECKREMOTES", "")
+                Assert.True(Until(Function() Setting(am, "LastRemoteUpdateDate") = "2024-05-06"))
+                Assert.Contains("<KEY>a</KEY>", Setting(am, "ProgramKeysManaged"))
+                Assert.Contains("<KEY>b</KEY>", Setting(am, "ProgramKeysManaged"))
             Finally
                 Api("/test/remotes", "[]")
             End Try
