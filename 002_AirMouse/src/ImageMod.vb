@@ -20,7 +20,7 @@ Module ImageMod
         Dim memStream As MemoryStream
         memStream = New MemoryStream()
         theImage.Save(memStream, jpegEncoder, encParams)
-        data = New Byte(memStream.Length) {}
+        data = New Byte(memStream.Length - 1) {}
         ' Save leaves the stream at its end, so rewind before reading back.
         memStream.Position = 0
         memStream.Read(data, 0, memStream.Length)

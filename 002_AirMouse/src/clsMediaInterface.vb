@@ -216,8 +216,8 @@ Public Class clsMediaInterface
 
     Public Sub checkForMediaProcess(ByVal processName As String)
 
-        If processName.ToLower = "spotify" Then isSpotifyRunning = False
-        If processName.ToLower = "itunes" Then isItunesRunning = False
+        If processName.ToLower = "spotify" Then isSpotifyRunning = True
+        If processName.ToLower = "itunes" Then isItunesRunning = True
 
     End Sub
 
@@ -445,69 +445,80 @@ Public Class clsMediaInterface
 
                 Catch ex As Exception
 
-                    isMediaPlaying = (iTunesApp().PlayerState = ITPlayerState.ITPlayerStatePlaying)
-                    trackName = iTunesApp().CurrentTrack.Name
-                    trackNumber = iTunesApp().CurrentTrack.TrackNumber
-                    trackDuration = iTunesApp().CurrentTrack.Duration
-                    trackPosition = iTunesApp().PlayerPosition
-                    haveSentTrackUpdate = True
+                    Try
+                        isMediaPlaying = (iTunesApp().PlayerState = ITPlayerState.ITPlayerStatePlaying)
+                        trackName = iTunesApp().CurrentTrack.Name
+                        trackNumber = iTunesApp().CurrentTrack.TrackNumber
+                        trackDuration = iTunesApp().CurrentTrack.Duration
+                        trackPosition = iTunesApp().PlayerPosition
+                        haveSentTrackUpdate = True
+                    Catch
+                    End Try
 
                 End Try
 
 
                 ' Artwork is re-read only when artist or album changes, so tracks from the same
                 ' album keep the cached bitmap.
-                If artistName <> iTunesApp().CurrentTrack.Artist Or albumName <> iTunesApp().CurrentTrack.Album Then
-                    artistName = iTunesApp().CurrentTrack.Artist
-                    albumName = iTunesApp().CurrentTrack.Album
+                Try
+                    If artistName <> iTunesApp().CurrentTrack.Artist Or albumName <> iTunesApp().CurrentTrack.Album Then
+                        artistName = iTunesApp().CurrentTrack.Artist
+                        albumName = iTunesApp().CurrentTrack.Album
 
-                    Dim artWorkCollection As IITArtworkCollection = iTunesApp().CurrentTrack.Artwork
+                        Dim artWorkCollection As IITArtworkCollection = iTunesApp().CurrentTrack.Artwork
+                        albumArtwork = Nothing
 
-                    If Not artWorkCollection Is Nothing Then
+                        If Not artWorkCollection Is Nothing Then
 
-                        If artWorkCollection.Count > 0 Then
+                            If artWorkCollection.Count > 0 Then
 
-                            ' The collection is indexed from 1, so this takes the first artwork.
-                            Dim artWork As IITArtwork = artWorkCollection(1)
+                                ' The collection is indexed from 1, so this takes the first artwork.
+                                Dim artWork As IITArtwork = artWorkCollection(1)
 
-                            If Not artWork Is Nothing Then
+                                If Not artWork Is Nothing Then
 
-                                Dim imgTemp As String = Path.GetTempFileName()
+                                    Dim imgTemp As String = Path.GetTempFileName()
 
-                                artWork.SaveArtworkToFile(imgTemp)
+                                    artWork.SaveArtworkToFile(imgTemp)
 
-                                If artWork.Format = ITArtworkFormat.ITArtworkFormatJPEG Then
-                                    artworkFormat = "jpg"
-                                ElseIf artWork.Format = ITArtworkFormat.ITArtworkFormatPNG Then
-                                    artworkFormat = "png"
-                                ElseIf artWork.Format = ITArtworkFormat.ITArtworkFormatBMP Then
-                                    artworkFormat = "bmp"
+                                    If artWork.Format = ITArtworkFormat.ITArtworkFormatJPEG Then
+                                        artworkFormat = "jpg"
+                                    ElseIf artWork.Format = ITArtworkFormat.ITArtworkFormatPNG Then
+                                        artworkFormat = "png"
+                                    ElseIf artWork.Format = ITArtworkFormat.ITArtworkFormatBMP Then
+                                        artworkFormat = "bmp"
+                                    End If
+
+                                    ' A copy, so the temporary file can be deleted.
+                                    Using img As Image = Image.FromFile(imgTemp)
+                                        albumArtwork = New Bitmap(img)
+                                    End Using
+                                    File.Delete(imgTemp)
+
+                                    ' COM wrappers are released at once rather than waiting for
+                                    ' garbage collection.
+                                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(artWork)
+
+                                    artWork = Nothing
+
                                 End If
-
-                                albumArtwork = CType(Image.FromFile(imgTemp), Bitmap)
-
-                                ' COM wrappers are released at once rather than waiting for
-                                ' garbage collection.
-                                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(artWork)
-
-                                artWork = Nothing
 
                             End If
 
+                            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(artWorkCollection)
+                            artWorkCollection = Nothing
+
+                        Else
+
+                            albumArtwork = Nothing
+
                         End If
 
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(artWorkCollection)
-                        artWorkCollection = Nothing
-
-                    Else
-
-                        albumArtwork = Nothing
+                        haveSentAlbumUpdate = True
 
                     End If
-
-                    haveSentAlbumUpdate = True
-
-                End If
+                Catch ex As Exception
+                End Try
 
                 ' The iTunes object is released before sending; the next iTunesApp() call creates
                 ' a new one.
@@ -668,12 +679,13 @@ Public Class clsMediaInterface
         If spotifyObject Is Nothing Then
             spotifyObject = createSpotifyObject()
 
-            If spotifyObject.Connect() Then
+            If spotifyObject IsNot Nothing AndAlso spotifyObject.Connect() Then
                 spotifyMusicHandler = spotifyObject.GetMusicHandler()
                 spotifyEventHandler = spotifyObject.GetEventHandler()
 
 
             Else
+                spotifyObject = Nothing
                 Return Nothing
             End If
 

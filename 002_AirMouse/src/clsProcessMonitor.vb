@@ -211,9 +211,9 @@ Public Class clsProcessMonitor
     End Function
 
     Public Sub pause(ms As Long)
-        Dim t As System.TimeSpan
-        t = Now.TimeOfDay
-        While (Now.TimeOfDay - t).TotalMilliseconds <= ms
+        Dim t As Date
+        t = Now
+        While (Now - t).TotalMilliseconds <= ms
             My.Application.DoEvents()
         End While
     End Sub
@@ -982,7 +982,7 @@ noChange:
         If bmp Is Nothing Then Return ""
         Dim ms As New IO.MemoryStream
         bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
-        Dim byteImage(ms.Length) As Byte
+        Dim byteImage(ms.Length - 1) As Byte
         ms.Position = 0
         ms.Read(byteImage, 0, ms.Length)
         bitmapToString = Convert.ToBase64String(byteImage)
@@ -995,7 +995,7 @@ noChange:
         If bmp Is Nothing Then Return ""
         Dim ms As New IO.MemoryStream
         bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
-        Dim byteImage(ms.Length) As Byte
+        Dim byteImage(ms.Length - 1) As Byte
         ms.Position = 0
         ms.Read(byteImage, 0, ms.Length)
         Return System.Text.Encoding.UTF8.GetString(byteImage)
@@ -1602,7 +1602,7 @@ L1:
 
 
     Public Function getDriveListing()
-        Dim listItems As String = "'"
+        Dim listItems As String = ""
 
         Dim drives() As String = System.IO.Directory.GetLogicalDrives
         Dim d As String
@@ -1613,6 +1613,7 @@ L1:
             End If
             listItems = listItems + d + EOUChar + d
         Next
+        Return listItems
     End Function
 
     Public Function getFolderPath(folderName As String) As String
@@ -1812,7 +1813,8 @@ sfiles:
         Dim ms As New System.IO.MemoryStream()
 
         image.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
-        byteArray = New Byte(ms.Length) {}
+        image.Dispose()
+        byteArray = New Byte(ms.Length - 1) {}
         ms.Position = 0
         ms.Read(byteArray, 0, ms.Length)
         Dim hash As String = generateHash(sPath)

@@ -49,6 +49,10 @@ Public Class MediaTests
             phone.Send("PROGRAMKEY", "TRACKPREV", "", "")
             Assert.NotNull(waitFor(phone, "MEDIATRACKUPDATE", Function(f) f(1) = "Morning Light"))
             Assert.Equal("Morning Light", itunes.ask("STATE")(2))
+            ' An album without artwork is sent with no artwork file, not the album before it.
+            File.Delete(Path.Combine(Path.GetTempPath(), "iTunes-standin-art", "Local Host.png"))
+            phone.Send("PROGRAMKEY", "TRACKPREV", "", "")
+            Assert.Equal({"MEDIAALBUMUPDATE", "Local Host", "Port Authority", "", "iTunes"}, waitFor(phone, "MEDIAALBUMUPDATE", Function(f) f(1) = "Local Host"))
         End Using
     End Sub
 
@@ -64,6 +68,39 @@ Public Class MediaTests
             Assert.Equal("Second Song", spotify.waitForState(2, "Second Song"))
             phone.Send("PROGRAMKEY", "TRACKPREV", "", "")
             Assert.Equal("Morning Light", spotify.waitForState(2, "Morning Light"))
+        End Using
+    End Sub
+
+    ''' <summary>A key that finds Spotify running but its player not answering yet is lost; a
+    ''' key once the player answers reaches it.</summary>
+    <Fact>
+    Public Sub SpotifyAnsweringLateTakesControls()
+        Dim port = AirMouseHarness.FreePort()
+        Using running As New StandIn("Spotify.exe", "AIRMOUSE_SPOTIFY_PORT"),
+              am As New AirMouseHarness(env:=New Dictionary(Of String, String) From {{"AIRMOUSE_SPOTIFY_PORT", port.ToString()}}),
+              phone = am.ConnectPhone()
+            phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+            ' The answer to the command after it shows the key was taken.
+            phone.Send("FOLDERPATH", "%DOCUMENTS%")
+            Assert.NotNull(phone.WaitFor("FOLDERPATH"))
+            Dim info As New ProcessStartInfo("mono", "Spotify.exe") With {.UseShellExecute = False, .RedirectStandardOutput = True,
+                .WorkingDirectory = Path.GetDirectoryName(AirMouseHarness.ExePath)}
+            info.EnvironmentVariables("AIRMOUSE_SPOTIFY_PORT") = port.ToString()
+            Using late = Process.Start(info)
+                Try
+                    ' The player prints its port and state at start, then its state at each key.
+                    late.StandardOutput.ReadLine()
+                    late.StandardOutput.ReadLine()
+                    Dim reported = late.StandardOutput.ReadLineAsync()
+                    Assert.True(Until(Function()
+                                          phone.Send("PROGRAMKEY", "PLAYPAUSE", "", "")
+                                          Return reported.Wait(1000)
+                                      End Function, 10000))
+                    Assert.Equal("Spotify: playing track 1 Morning Light", reported.Result)
+                Finally
+                    late.Kill()
+                End Try
+            End Using
         End Using
     End Sub
 
