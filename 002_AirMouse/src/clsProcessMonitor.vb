@@ -1661,7 +1661,7 @@ L1:
             Next
             GoTo sfiles
         End If
-        If dirPath.Length > 0 And Dir(dirPath, FileAttribute.Directory) = "" And (dirPath.Substring(1, 1) <> "%" And dirPath.Substring(dirPath.Length - 1, 1) <> "%") Then
+        If dirPath.Length > 0 And Dir(dirPath, FileAttribute.Directory) = "" And (dirPath.Substring(0, 1) <> "%" And dirPath.Substring(dirPath.Length - 1, 1) <> "%") Then
             GoTo sfiles
         End If
 

@@ -93,6 +93,19 @@ Public Class FilesTests
         End Using
     End Sub
 
+    ''' <summary>The empty path lists the drives; a drive lists its folders.</summary>
+    <Fact>
+    Public Sub DrivesListedAndOpened()
+        Using am As New AirMouseHarness(), phone = am.ConnectPhone()
+            phone.Send("FILELIST", "", "NAME", "ASC")
+            Dim drive = phone.WaitFor("FILELIST")(2).Split(EOG)(0).Split(EOU)(1)
+            phone.Send("FILELIST", drive, "NAME", "ASC")
+            Dim listed = phone.WaitFor("FILELIST")
+            Assert.Equal(drive, listed(1))
+            Assert.NotEmpty(listedNames(listed))
+        End Using
+    End Sub
+
     ''' <summary>A picture's details: its thumbnail, scaled into 256 by 256 with its proportions,
     ''' as a file frame named by the path's hash, then FILEDETAILS with the folder and file size.</summary>
     <Fact>
