@@ -408,12 +408,16 @@ Public Class CloudConnectionManager
                      Catch ex As GatewayException
                          DebugLog("heartbeat gateway failed status=" & ex.StatusCode.ToString() & " code=" & ex.ErrorCode & " message=" & ex.Message)
                          ' A 401 from the heartbeat is treated as a rejected device credential.
-                         ' The stored identity is cleared and the services stop, which leaves the
-                         ' app signed out.
+                         ' The stored identity is cleared, and the services stop and the
+                         ' subscription status is cleared on the UI thread, which leaves the app
+                         ' signed out.
                          If ex.StatusCode = 401 Then
                              storage.ClearCloudIdentity()
-                             StopCloudServices()
-                             RaiseEvent StateChanged()
+                             owner.BeginInvoke(New MethodInvoker(Sub()
+                                                                     StopCloudServices()
+                                                                     ClearSubscriptionStatus()
+                                                                     RaiseEvent StateChanged()
+                                                                 End Sub))
                          End If
                      Catch ex As Exception
                          DebugLog("heartbeat failed: " & ex.GetType().Name & ": " & ex.Message)

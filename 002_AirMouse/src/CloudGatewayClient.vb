@@ -133,7 +133,7 @@ Public Class CloudGatewayClient
     End Function
 
     Public Function GetAppIceCandidates(deviceId As String, credential As String, requestId As String, afterCreatedAt As String) As JObject
-        Dim path = "/v1/devices/" & Uri.EscapeDataString(deviceId) & "/connection-requests/" & Uri.EscapeDataString(requestId) & "/candidates/device"
+        Dim path = "/v1/devices/" & Uri.EscapeDataString(deviceId) & "/connection-requests/" & Uri.EscapeDataString(requestId) & "/candidates/app"
         ' The after filter is sent only when non-empty. Nothing also counts as empty here.
         If afterCreatedAt <> "" Then path &= "?after=" & Uri.EscapeDataString(afterCreatedAt)
         Return SendDeviceJson("GET", path, deviceId, credential, Nothing)
@@ -212,21 +212,21 @@ Public Class CloudGatewayClient
                 request.Headers(pair.Key) = pair.Value
             Next
         End If
-        ' HttpWebRequest throws if a GET writes a request body, so any body given with GET is
-        ' ignored.
-        If body IsNot Nothing AndAlso method <> "GET" Then
-            Dim payload = JsonConvert.SerializeObject(body)
-            Dim bytes = Encoding.UTF8.GetBytes(payload)
-            request.ContentType = "application/json"
-            ' ContentLength must be the UTF-8 byte count, not the character count. For example,
-            ' "é" counts as 2 bytes.
-            request.ContentLength = bytes.Length
-            Using requestStream As Stream = request.GetRequestStream()
-                requestStream.Write(bytes, 0, bytes.Length)
-            End Using
-        End If
-
         Try
+            ' HttpWebRequest throws if a GET writes a request body, so any body given with GET is
+            ' ignored.
+            If body IsNot Nothing AndAlso method <> "GET" Then
+                Dim payload = JsonConvert.SerializeObject(body)
+                Dim bytes = Encoding.UTF8.GetBytes(payload)
+                request.ContentType = "application/json"
+                ' ContentLength must be the UTF-8 byte count, not the character count. For example,
+                ' "é" counts as 2 bytes.
+                request.ContentLength = bytes.Length
+                Using requestStream As Stream = request.GetRequestStream()
+                    requestStream.Write(bytes, 0, bytes.Length)
+                End Using
+            End If
+
             Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
                 ' A 204 response or an empty body yields an empty JObject. Callers therefore get
                 ' either an object or an exception, never Nothing.

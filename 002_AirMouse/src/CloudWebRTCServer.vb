@@ -49,7 +49,7 @@ Public Class CloudWebRTCServer
     Private ReadOnly sessions As New ConcurrentDictionary(Of String, CloudRtcSession)
     Private pollTimer As Threading.Timer
     Private realtime As CloudWebSocketClient
-    Private isChecking As Boolean
+    Private isChecking As Integer
 
     Public Sub New(gatewayClient As CloudGatewayClient, cloudStorage As CloudStorage, form As frmMain)
         client = gatewayClient
@@ -169,8 +169,12 @@ Public Class CloudWebRTCServer
                                              End Sub
         Dim session As CloudRtcSession = Nothing
         ' Attaching the socket to the session lets Session.Close shut it down along with the peer.
+        ' When the session is already gone, nothing would ever close the socket, so it is not
+        ' started.
         If sessions.TryGetValue(requestId, session) Then
             session.ConnectionRealtime = connectionRealtime
+        Else
+            Return
         End If
         Task.Run(Async Function() Await connectionRealtime.StartAsync())
     End Sub
@@ -213,8 +217,7 @@ Public Class CloudWebRTCServer
     ''' clears it even on early Return or failure, so the next trigger can run.
     ''' </summary>
     Private Sub CheckPendingRequests()
-        If isChecking Then Return
-        isChecking = True
+        If Interlocked.CompareExchange(isChecking, 1, 0) <> 0 Then Return
         Task.Run(Sub()
                      Try
                          Dim deviceId = storage.GetString("CloudGatewayDeviceID", "")
@@ -234,7 +237,7 @@ Public Class CloudWebRTCServer
                      Catch ex As Exception
                          DebugLog("pending request check failed: " & ExceptionSummary(ex))
                      Finally
-                         isChecking = False
+                         isChecking = 0
                      End Try
                  End Sub)
     End Sub
@@ -249,7 +252,7 @@ Public Class CloudWebRTCServer
         Dim requestId = item.Value(Of String)("id")
         Dim connectionSecret = item.Value(Of String)("connectionSecret")
         Dim offer = TryCast(item("offer"), JObject)
-        Dim offerSdp = If(offer Is Nothing, "", offer.Value(Of String)("sdp"))
+        Dim offerSdp = If(offer Is Nothing, "", If(offer.Value(Of String)("sdp"), ""))
         ' A request without an id cannot be rejected, so it is only logged.
         If requestId = "" OrElse connectionSecret = "" OrElse offerSdp = "" Then
             DebugLog("reject request missing fields request=" & requestId & " secret=" & (connectionSecret <> "").ToString() & " offerSdpLength=" & offerSdp.Length.ToString())
@@ -497,7 +500,7 @@ Public Class CloudWebRTCServer
         Private realtimeDataChannel As RTCDataChannel
         Private authenticated As Boolean
         Private lastCandidateCreatedAt As String = ""
-        Private fetchingCandidates As Boolean
+        Private fetchingCandidates As Integer
         Private connectionTimer As Threading.Timer
         Private closed As Boolean
 
@@ -588,8 +591,7 @@ Public Class CloudWebRTCServer
         ''' AnswerRequest.
         ''' </summary>
         Public Sub FetchRemoteCandidates()
-            If fetchingCandidates Then Return
-            fetchingCandidates = True
+            If Interlocked.CompareExchange(fetchingCandidates, 1, 0) <> 0 Then Return
             Task.Run(Sub()
                          Try
                              Dim deviceId = storage.GetString("CloudGatewayDeviceID", "")
@@ -614,7 +616,7 @@ Public Class CloudWebRTCServer
                          Catch ex As Exception
                              DebugLog("remote candidate fetch failed request=" & requestId & ": " & ExceptionSummary(ex))
                          Finally
-                             fetchingCandidates = False
+                             fetchingCandidates = 0
                          End Try
                      End Sub)
         End Sub
@@ -725,8 +727,9 @@ Public Class CloudWebRTCServer
             End If
 
             ' Chunk frames are detected by their leading bytes, whichever payload protocol
-            ' delivered them.
-            If IsChunkFrame(data) Then
+            ' delivered them. A legacy text chunk has the same prefix but only five separators, so
+            ' it splits into exactly six fields and goes to the legacy handler below.
+            If IsChunkFrame(data) AndAlso text.Split("|"c).Length <> 6 Then
                 HandleChunkFrame(data)
                 Return
             End If

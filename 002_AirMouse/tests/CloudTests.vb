@@ -34,9 +34,10 @@ Public Class CloudTests
         End Using
     End Sub
 
-    ''' <summary>A phone's connection request is answered; its data channel is closed on a wrong
-    ''' secret and welcomed on the right one, then CONNECT is accepted and a reply over 15000 bytes
-    ''' arrives in chunks.</summary>
+    ''' <summary>A request whose offer has no sdp is rejected. A phone's connection request is
+    ''' answered and the phone's candidates reach the device; its data channel is closed on a wrong
+    ''' secret and welcomed on the right one, then CONNECT is accepted, a reply over 15000 bytes
+    ''' arrives in chunks, and a command sent in legacy text chunks is run.</summary>
     <Fact>
     Public Sub PhoneConnectsThroughGateway()
         Dim folder = Path.Combine(Path.GetTempPath(), "cloud-files-" & Guid.NewGuid().ToString("N"))
@@ -47,6 +48,8 @@ Public Class CloudTests
         Try
             Using am = StartSignedIn()
                 Dim deviceId = CloudSetting(am, "CloudGatewayDeviceID")
+                Dim noSdp = Api("POST", "/test/connection-requests", New JObject From {{"deviceId", deviceId}}).Value(Of String)("id")
+                Assert.True(Until(Function() Api("GET", "/test/connection-requests/" & noSdp).Value(Of String)("status") = "rejected"))
                 Using phone = RemotePhone.Connect(deviceId)
                     phone.SendText("MMWRTCAUTH|wrong")
                     Assert.Null(phone.Receive())
@@ -60,6 +63,11 @@ Public Class CloudTests
                     Dim list = phone.WaitFor("FILELIST")
                     Assert.True(Encoding.UTF8.GetByteCount(list) > 15000 AndAlso phone.Chunks > 1)
                     Assert.Contains("long name to fill the list 300.txt", list)
+                    ' MMWRTCCHUNK|id|index|total|kind|base64, the command in two parts.
+                    Dim command = Encoding.UTF8.GetBytes(String.Join(AirMouseHarness.EOR, "FILELIST", folder, "NAME", "ASC"))
+                    phone.SendText("MMWRTCCHUNK|legacy|0|2|text|" & Convert.ToBase64String(command, 0, 20))
+                    phone.SendText("MMWRTCCHUNK|legacy|1|2|text|" & Convert.ToBase64String(command, 20, command.Length - 20))
+                    Assert.Contains("long name to fill the list 300.txt", phone.WaitFor("FILELIST"))
                 End Using
             End Using
         Finally
@@ -70,7 +78,8 @@ Public Class CloudTests
     ''' <summary>Unpaid, Show Temporary QR Code starts no session (it is disabled). Paid (the test's own
     ''' call), it shows the QR of a session the stand-in knows; a browser joining closes it; a wrong
     ''' password gets "Incorrect password", the right one an access token, and input.move moves the
-    ''' pointer; the token works on the next session until Revoke.</summary>
+    ''' pointer; the token works on the next session until Revoke; back to unpaid, that connected
+    ''' session's desktop socket is closed.</summary>
     <Fact>
     Public Sub OneTimeQrTakesPasswordThenTokenUntilRevoked()
         Using am = StartSignedIn()
@@ -104,6 +113,8 @@ Public Class CloudTests
                     Click(WaitWindow("Revoke"))
                     Click(WaitWindow("OK"))
                     Assert.False(browser.Auth("accessToken", token).Value(Of Boolean)("ok"))
+                    Api("POST", "/test/plan", New JObject From {{"paid", False}})
+                    Assert.True(Until(Function() Not Api("GET", "/test/web-remote/sessions").Any(Function(s) s.Value(Of String)("deviceId") = deviceId AndAlso s.Value(Of Boolean)("desktopConnected"))))
                 End Using
             Finally
                 Api("POST", "/test/plan", New JObject From {{"paid", False}})
@@ -204,9 +215,10 @@ Public Class CloudTests
     ' ---- windows (xdotool) ----
 
     ''' <summary>
-    ''' The phone on the gateway: a connection request with an offer, then the device's data channel,
-    ''' which the SIPSorcery stand-in carries over one loopback TCP connection to its announced host
-    ''' candidate (frames: kind, channel id, big-endian length, payload).
+    ''' The phone on the gateway: a connection request with an offer and a candidate of its own, then
+    ''' the device's data channel, which the SIPSorcery stand-in carries over one loopback TCP
+    ''' connection to its announced host candidate (frames: kind, channel id, big-endian length,
+    ''' payload).
     ''' </summary>
     Private Class RemotePhone
         Implements IDisposable
@@ -219,6 +231,8 @@ Public Class CloudTests
 
         Public Shared Function Connect(deviceId As String) As RemotePhone
             Dim request = Api("POST", "/test/connection-requests", New JObject From {{"sdp", "v=0" & vbCrLf & "a=mid:0" & vbCrLf}, {"deviceId", deviceId}})
+            Api("POST", "/test/connection-requests/" & request.Value(Of String)("id") & "/candidates", New JObject From {
+                {"candidate", "candidate:1 1 tcp 2128609279 127.0.0.1 9 typ host tcptype active"}, {"sdpMid", "0"}, {"sdpMLineIndex", 0}})
             Dim candidate As String = Nothing
             Assert.True(Until(Function()
                                   Dim state = Api("GET", "/test/connection-requests/" & request.Value(Of String)("id"))

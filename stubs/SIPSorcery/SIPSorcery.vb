@@ -8,8 +8,10 @@
 '     port and announces it through onicecandidate as one host candidate:
 '       candidate:1 1 tcp 2128609279 127.0.0.1 <port> typ host tcptype passive
 '     (with iceTransportPolicy relay no candidate is announced and nothing listens).
-'  3. The phone connects one TCP connection to that address; the listener then stops. The phone's own
-'     candidates (addIceCandidate) are not used: the device side only listens.
+'  3. The phone connects one TCP connection to that address; the listener then stops. The device
+'     side only listens, but as ICE checks need a candidate pair, the connection carries nothing
+'     (and the peer stays connecting) until one of the phone's candidates has been added
+'     (addIceCandidate); their addresses are not used.
 '
 ' Framing on that connection, both directions (integers big-endian):
 '   byte 0      kind: 1 = open channel, 2 = text message, 3 = binary message, 4 = close channel
@@ -162,6 +164,7 @@ Namespace SIPSorcery.Net
         Private connection As TcpClient
         Private stream As NetworkStream
         Private isClosed As Boolean
+        Private ReadOnly remoteCandidateAdded As New Threading.ManualResetEventSlim(False)
         Private state As RTCSignalingState = RTCSignalingState.stable
 
         Public Event onicecandidate(candidate As RTCIceCandidate)
@@ -237,7 +240,9 @@ Namespace SIPSorcery.Net
         End Function
 
         Public Sub addIceCandidate(init As RTCIceCandidateInit)
-            ' The phone connects to this side's candidate, so its own candidates are not needed.
+            ' The phone connects to this side's candidate; one of its own only lets the connection
+            ' go on (see the top of this file).
+            If init IsNot Nothing AndAlso Not String.IsNullOrEmpty(init.candidate) Then remoteCandidateAdded.Set()
         End Sub
 
         Public Sub close()
@@ -248,6 +253,7 @@ Namespace SIPSorcery.Net
                 open = New List(Of RTCDataChannel)(channels.Values)
                 channels.Clear()
             End SyncLock
+            remoteCandidateAdded.Set()
             Try
                 If listener IsNot Nothing Then listener.Stop()
                 If connection IsNot Nothing Then connection.Close()
@@ -302,6 +308,7 @@ Namespace SIPSorcery.Net
                 ' close() stopped the listener.
                 Return
             End Try
+            remoteCandidateAdded.Wait()
             If isClosed Then
                 connection.Close()
                 Return

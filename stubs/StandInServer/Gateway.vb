@@ -70,7 +70,8 @@ Module Gateway
         ElseIf Matches(parts, "v1/ice-servers") OrElse Matches(parts, "v1/web-remote/*") OrElse
                Matches(parts, "v1/web-remote/*/*") OrElse Matches(parts, "v1/devices/*/*") OrElse
                Matches(parts, "v1/devices/*/connection-requests/*/*") OrElse
-               Matches(parts, "v1/devices/*/connection-requests/*/candidates/device") Then
+               Matches(parts, "v1/devices/*/connection-requests/*/candidates/device") OrElse
+               Matches(parts, "v1/devices/*/connection-requests/*/candidates/app") Then
             ' Every remaining call is a device call: X-Device-Id and X-Device-Credential headers,
             ' and a device id in the path must be the same device.
             Dim pathId = If(parts(1) = "devices", parts(2), Nothing)
@@ -114,7 +115,8 @@ Module Gateway
             End SyncLock
             ReplyJson(e, 200, New JObject From {{"requests", list}})
         ElseIf Matches(parts, "v1/devices/*/connection-requests/*/answer") OrElse
-               Matches(parts, "v1/devices/*/connection-requests/*/candidates/device") Then
+               Matches(parts, "v1/devices/*/connection-requests/*/candidates/device") OrElse
+               Matches(parts, "v1/devices/*/connection-requests/*/candidates/app") Then
             Dim request As ConnectionRequest = Nothing
             SyncLock Gate
                 Requests.TryGetValue(parts(4), request)
@@ -123,7 +125,8 @@ Module Gateway
                 ReplyError(e, 404, "request_not_found", "No such connection request for this device.")
             ElseIf method = "POST" AndAlso parts(5) = "answer" Then
                 AnswerRequest(e, request)
-            ElseIf method = "POST" Then
+            ElseIf method = "POST" AndAlso parts.Last() = "device" Then
+                ' The device posts its own candidates to candidates/device.
                 Dim body = ReadJson(e)
                 Dim entry = AddCandidate(request, TryCast(body("candidate"), JObject), "device")
                 If entry Is Nothing Then
@@ -131,10 +134,11 @@ Module Gateway
                 Else
                     ReplyJson(e, 200, New JObject From {{"candidate", entry}})
                 End If
-            ElseIf method = "GET" Then
-                ' The device reads the app's candidates here, newer than "after" when given. "after"
-                ' is read as a UTC time in any form (a JSON reader may have turned createdAt into
-                ' a date and back into text); one that does not parse filters nothing.
+            ElseIf method = "GET" AndAlso parts.Last() = "app" Then
+                ' The device reads the app's candidates from candidates/app, newer than "after"
+                ' when given. "after" is read as a UTC time in any form (a JSON reader may have
+                ' turned createdAt into a date and back into text); one that does not parse
+                ' filters nothing.
                 Dim after As DateTime = DateTime.MinValue
                 DateTime.TryParse(If(e.Request.QueryString("after"), ""), Globalization.CultureInfo.InvariantCulture,
                                   Globalization.DateTimeStyles.AssumeUniversal Or Globalization.DateTimeStyles.AdjustToUniversal, after)

@@ -77,12 +77,12 @@ Module TestApi
                 Gateway.NotifyAllDevices(New JObject From {{"type", "device.subscription_status.changed"}})
                 ReplyJson(e, 200, New JObject From {{"subscribed", Gateway.Paid}, {"commercialPlanActive", Gateway.Commercial}})
             Case "POST connection-requests"
-                ' The phone's offer: {"sdp", "deviceId"?, "connectionSecret"?}; the device defaults
-                ' to the one registered last.
+                ' The phone's offer: {"sdp"?, "deviceId"?, "connectionSecret"?}; the device defaults
+                ' to the one registered last. Without an sdp the offer's sdp is null.
                 Dim body = ReadJson(e)
                 Dim deviceId = If(body.Value(Of String)("deviceId"), Gateway.LastRegisteredDeviceId)
-                If Not Gateway.Devices.ContainsKey(deviceId) OrElse If(body.Value(Of String)("sdp"), "") = "" Then
-                    ReplyError(e, 400, "invalid_request", "Needs an sdp and a registered device.")
+                If Not Gateway.Devices.ContainsKey(deviceId) Then
+                    ReplyError(e, 400, "invalid_request", "Needs a registered device.")
                     Return
                 End If
                 Dim request = Gateway.NewConnectionRequest(deviceId, body.Value(Of String)("sdp"), body.Value(Of String)("connectionSecret"))
