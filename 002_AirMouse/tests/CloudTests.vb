@@ -276,10 +276,14 @@ Public Class CloudTests
             Loop
         End Function
 
+        ''' <summary>The next message starting with name; Nothing once the device has closed or after
+        ''' 20 seconds of other messages.</summary>
         Public Function WaitFor(name As String) As String
+            Dim sw = Stopwatch.StartNew()
             Do
                 Dim message = Receive()
                 If message Is Nothing OrElse message.StartsWith(name) Then Return message
+                If sw.ElapsedMilliseconds > 20000 Then Return Nothing
             Loop
         End Function
 
