@@ -9,11 +9,6 @@ Public Class CloudWebRemoteServer
     Private reusableSession As RemoteSession
     Private activeSessions As New List(Of RemoteSession)
     Private rotationTimer As Threading.Timer
-    ''' <summary>
-    ''' Held while the pending persistent session is started, stopped or rotated, so a rotation
-    ''' running on the timer thread and the same work on the UI thread never both replace it.
-    ''' </summary>
-    Private ReadOnly rotationLock As New Object
 
     Public Sub New(form As frmMain, gatewayClient As CloudGatewayClient, cloudStorage As CloudStorage)
         owner = form
@@ -82,27 +77,23 @@ Public Class CloudWebRemoteServer
     End Sub
 
     Public Sub StartPersistentQr()
-        SyncLock rotationLock
-            ' Stopping first ensures there is only one timer and one pending persistent session.
-            StopPersistentQr()
-            CreatePersistentSession()
-            ' The interval is clamped to 30..86400 seconds. For example, 10 becomes 30 and the
-            ' default is 600. The timer first fires after one full interval.
-            Dim seconds = Math.Max(30, Math.Min(86400, storage.GetInteger("WebRemoteRotateSeconds", 600)))
-            rotationTimer = New Threading.Timer(AddressOf RotatePersistent, Nothing,
-                                                TimeSpan.FromSeconds(seconds), TimeSpan.FromSeconds(seconds))
-        End SyncLock
+        ' Stopping first ensures there is only one timer and one pending persistent session.
+        StopPersistentQr()
+        CreatePersistentSession()
+        ' The interval is clamped to 30..86400 seconds. For example, 10 becomes 30 and the default
+        ' is 600. The timer first fires after one full interval.
+        Dim seconds = Math.Max(30, Math.Min(86400, storage.GetInteger("WebRemoteRotateSeconds", 600)))
+        rotationTimer = New Threading.Timer(AddressOf RotatePersistent, Nothing,
+                                            TimeSpan.FromSeconds(seconds), TimeSpan.FromSeconds(seconds))
     End Sub
 
     Public Sub StopPersistentQr()
-        SyncLock rotationLock
-            rotationTimer?.Dispose()
-            rotationTimer = Nothing
-            ' Only the pending QR session is cancelled at the gateway. Connected persistent
-            ' sessions stay in activeSessions.
-            CloseSession(pendingPersistent, True)
-            pendingPersistent = Nothing
-        End SyncLock
+        rotationTimer?.Dispose()
+        rotationTimer = Nothing
+        ' Only the pending QR session is cancelled at the gateway. Connected persistent sessions
+        ' stay in activeSessions.
+        CloseSession(pendingPersistent, True)
+        pendingPersistent = Nothing
     End Sub
 
     Public Sub EnableReusableLink(regenerate As Boolean)
@@ -208,22 +199,20 @@ Public Class CloudWebRemoteServer
     End Function
 
     Private Sub RotatePersistent(state As Object)
-        SyncLock rotationLock
-            ' Keep a connected device online; only expire an unused pending QR.
-            If pendingPersistent IsNot Nothing AndAlso Not pendingPersistent.ClientConnected Then
-                CloseSession(pendingPersistent, True)
-                pendingPersistent = Nothing
-            End If
-            If storage.GetBoolean("WebRemotePersistentQREnabled", False) Then
-                Try
-                    CreatePersistentSession()
-                Catch ex As Exception
-                    ' This runs on a timer thread, where an exception would end the process. The
-                    ' gateway may be unreachable, or the account signed out or unpaid; the next
-                    ' rotation tries again.
-                End Try
-            End If
-        End SyncLock
+        ' Keep a connected device online; only expire an unused pending QR.
+        If pendingPersistent IsNot Nothing AndAlso Not pendingPersistent.ClientConnected Then
+            CloseSession(pendingPersistent, True)
+            pendingPersistent = Nothing
+        End If
+        If storage.GetBoolean("WebRemotePersistentQREnabled", False) Then
+            Try
+                CreatePersistentSession()
+            Catch ex As Exception
+                ' This runs on a timer thread, where an exception would end the process. The
+                ' gateway may be unreachable, or the account signed out or unpaid; the next
+                ' rotation tries again.
+            End Try
+        End If
     End Sub
 
     Private Function CreateSession(mode As String) As RemoteSession
