@@ -234,7 +234,8 @@ Public Class AirMouseHarness
     Public Function ConnectPhone(Optional pass As String = "") As PhoneClient
         Dim phone = PhoneClient.Tcp(Port)
         phone.Send("CONNECT", pass, "5")
-        Dim reply = phone.WaitFor("CONNECTED")
+        ' The update check runs on the window's thread after the server listens.
+        Dim reply = phone.WaitFor("CONNECTED", 30000)
         If reply Is Nothing OrElse reply(1) <> "YES" Then Throw New Exception("not connected: " & If(reply Is Nothing, "no reply", String.Join("|", reply)))
         Return phone
     End Function

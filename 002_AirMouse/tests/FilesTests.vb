@@ -176,7 +176,12 @@ Public Class FilesTests
     Public Sub TextAndImagePastedThroughClipboard()
         Dim desktopApp = desktopClipboard.Value
         Using am As New AirMouseHarness(), phone = am.ConnectPhone()
+            ' The first poll after connect takes the clipboard as seen.
+            Thread.Sleep(2000)
             desktopApp.SetText("held on the desktop")
+            ' Sent just after the clipboard poll has read it: Mono can lose an answer when both
+            ' threads ask the desktop at once.
+            Assert.NotNull(phone.WaitFor("CLIPBOARDUPDATE"))
             phone.Send("TEXT", "hello")
             Assert.NotNull(am.WaitForUser32("keybd_event 86 "))
             ' The desktop may still read its own text at first: what stands after the paste is asked.
