@@ -6,9 +6,9 @@ set -euo pipefail
 root="$(cd "$(dirname "$0")" && pwd)"
 export MONO_IOMAP=all
 
-dotnet build "$root/002_AirMouse/src/AirMouse.vbproj" -nologo -v q
-dotnet build "$root/001_My/src/App.vbproj" -nologo -v q
-dotnet build "$root/002_AirMouse/tests/AirMouse.Tests.vbproj" -nologo -v q
+dotnet build "$root/AirMouse/src/AirMouse.vbproj" -nologo -v q
+dotnet build "$root/UIHelperSecure/src/App.vbproj" -nologo -v q
+dotnet build "$root/AirMouse/tests/AirMouse.Tests.vbproj" -nologo -v q
 
 started=""
 trap 'kill $started 2>/dev/null || true' EXIT
@@ -23,4 +23,4 @@ echo "$standin"
 case "$standin" in *"server started"*) started="$started $(cat "$root/stubs/StandInServer/run/server-${STANDIN_PORT:-8443}.pid")" ;; esac
 
 runner="$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)"
-mono "$runner" "$root/002_AirMouse/tests/bin/Debug/net48/AirMouse.Tests.dll" -noshadow "$@"
+mono "$runner" "$root/AirMouse/tests/bin/Debug/net48/AirMouse.Tests.dll" -noshadow "$@"

@@ -8,7 +8,7 @@ root="$(cd "$(dirname "$0")" && pwd)"
 export MONO_IOMAP=all
 export AIRMOUSE_USER32_LOG="${AIRMOUSE_USER32_LOG:-$root/stubs/desktop/user32.log}"
 export AIRMOUSE_DESKTOP="${AIRMOUSE_DESKTOP:-$root/stubs/desktop/desktop.txt}"
-cd "$root/002_AirMouse/src/bin/Debug/net48"
+cd "$root/AirMouse/src/bin/Debug/net48"
 # Mono names another process after its executable file, so AirMouse runs on a copy of the Mono
 # runtime named AirMouse: its single-instance check looks for other processes by that name.
 runtime="${TMPDIR:-/tmp}/airmouse-bin/AirMouse"

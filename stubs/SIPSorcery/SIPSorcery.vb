@@ -1,5 +1,5 @@
 ' Stand-in for the SIPSorcery library's WebRTC peer connection (namespace SIPSorcery.Net): only the
-' types and members that 002_AirMouse/src/CloudWebRTCServer.vb calls. It answers an offer, and its
+' types and members that AirMouse/src/CloudWebRTCServer.vb calls. It answers an offer, and its
 ' data channels are carried over one loopback TCP connection instead of ICE/DTLS/SCTP.
 '
 ' How a test plays the phone:

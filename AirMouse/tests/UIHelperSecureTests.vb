@@ -5,7 +5,7 @@ Public Class UIHelperSecureTests
 
     <Fact>
     Public Sub StartShowsUIHelperSecureWindow()
-        Dim exe = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(AirMouseHarness.ExePath), "..", "..", "..", "..", "..", "001_My", "src", "bin", "Debug", "net48", "App.exe"))
+        Dim exe = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(AirMouseHarness.ExePath), "..", "..", "..", "..", "..", "UIHelperSecure", "src", "bin", "Debug", "net48", "App.exe"))
         Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False}
         Using app = Process.Start(info)
             Try
