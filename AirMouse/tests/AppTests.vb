@@ -1,8 +1,8 @@
 Imports System.Threading
 
 ''' <summary>
-''' The front application, its key map, hotkeys and scripts, and browser navigation (JOBS 5, 6,
-''' 12): a real process (sleep) is the desktop stand-in's foreground window, ProgramKeys holds its
+''' The front application, its key map, hotkeys and scripts, and browser navigation: a real
+''' process (sleep) is the desktop stand-in's foreground window, ProgramKeys holds its
 ''' map, and the keys reach the stand-in's log.
 ''' </summary>
 Public Class AppTests

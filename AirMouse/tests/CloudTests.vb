@@ -7,7 +7,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
-''' The cloud account, the phone's connection through the gateway and Web Remote (JOBS 18, 19, 20),
+''' The cloud account, the phone's connection through the gateway and Web Remote,
 ''' each from AirMouse's own start on the stand-in server (stubs/StandInServer, port STANDIN_PORT or
 ''' 8443), signed in through the first-run prompt. The tests act as the phone and the browser through
 ''' the stand-in, and read and press the windows by their X window names (xdotool).

@@ -2,7 +2,7 @@ Imports System.Threading
 Imports Makaretu.Dns
 
 ''' <summary>
-''' The phone's connection (JOBS 1, 2, 13): TCP, WebSocket and UDP servers, the password rules, the
+''' The phone's connection: TCP, WebSocket and UDP servers, the password rules, the
 ''' command dispatch and Bonjour, each through AirMouse's own start.
 ''' </summary>
 Public Class ConnectionTests
@@ -103,7 +103,7 @@ Public Class ConnectionTests
         End Using
     End Sub
 
-    ''' <summary>A second AirMouse started while one runs exits at once (JOBS 1: a single instance).</summary>
+    ''' <summary>A second AirMouse started while one runs exits at once (a single instance).</summary>
     <Fact>
     Public Sub SecondInstanceExits()
         Using am As New AirMouseHarness()

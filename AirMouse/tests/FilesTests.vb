@@ -6,7 +6,7 @@ Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Applications, windows, files and the clipboard (JOBS 7, 8, 9), each through AirMouse's own
+''' Applications, windows, files and the clipboard, each through AirMouse's own
 ''' start and a phone on TCP.
 ''' </summary>
 Public Class FilesTests

@@ -1,7 +1,7 @@
 Imports System.Threading
 
 ''' <summary>
-''' The pointer and the keyboard (JOBS 3, 4) on the desktop stand-in: moves of the X pointer scaled
+''' The pointer and the keyboard on the desktop stand-in: moves of the X pointer scaled
 ''' by the Motion tab, and the user32 calls that taps, clicks, scrolling, keys and calls leave.
 ''' </summary>
 Public Class InputTests

@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Threading
 
 ''' <summary>
-''' Media players and presentations (JOBS 10, 11) on the stand-in programs of stubs/ (iTunes,
+''' Media players and presentations on the stand-in programs of stubs/ (iTunes,
 ''' Spotify, POWERPNT), each started from AirMouse's folder on its own port.
 ''' </summary>
 Public Class MediaTests

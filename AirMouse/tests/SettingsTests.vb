@@ -5,8 +5,8 @@ Imports System.Threading
 Imports System.Xml.Linq
 
 ''' <summary>
-''' The settings window, tray menu, first run, hot key setup, updates and managed remotes (JOBS 1,
-''' 14, 15, 17), each from AirMouse's own start. The tests press the windows by their X window names
+''' The settings window, tray menu, first run, hot key setup, updates and managed remotes,
+''' each from AirMouse's own start. The tests press the windows by their X window names
 ''' (xdotool) and read the effects: the settings file, Mono's registry under HOME, the ports, the
 ''' desktop stand-in's log and what AirMouse prints.
 ''' </summary>

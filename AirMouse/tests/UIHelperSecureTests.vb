@@ -1,5 +1,5 @@
 ''' <summary>
-''' The second program, App (JOBS 21): its start shows the UIHelperSecure window.
+''' The second program, App: its start shows the UIHelperSecure window.
 ''' </summary>
 Public Class UIHelperSecureTests
 

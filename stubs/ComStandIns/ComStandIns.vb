@@ -1,4 +1,4 @@
-' Stand-ins for the Windows COM objects AirMouse creates with VB's CreateObject (DESIGN section 2):
+' Stand-ins for the Windows COM objects AirMouse creates with VB's CreateObject:
 ' "Shell.Application". In AirMouse's folder, CreateObject finds this class by its ProgId. Only the members AirMouse calls, late bound.
 Imports System.IO
 Imports System.Runtime.InteropServices

@@ -1,4 +1,4 @@
-' Stand-in for PowerPoint and its automation object "PowerPoint.Application" (DESIGN section 2).
+' Stand-in for PowerPoint and its automation object "PowerPoint.Application".
 ' This assembly is named POWERPNT. Started, it is the PowerPoint program, a process named POWERPNT
 ' (NamedProcess) holding one open presentation: the slide titles in the text file given as its
 ' argument, one a line, else five slides "Slide 1" to "Slide 5"; and its slide show, running or

@@ -1,4 +1,4 @@
-' Stand-in for Spotify and the SpotifyAPI.SpotifyLocalAPI library (DESIGN section 2). This
+' Stand-in for Spotify and the SpotifyAPI.SpotifyLocalAPI library. This
 ' assembly is named Spotify. Started ("mono Spotify.exe"), it is the player
 ' (stubs/StandInProcess/MediaPlayer.vb) on loopback port AIRMOUSE_SPOTIFY_PORT (default 48112), in
 ' a process named Spotify (NamedProcess), the name clsMediaInterface looks for. Referenced, it is

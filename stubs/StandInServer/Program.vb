@@ -1,4 +1,4 @@
-' Stand-in for two outside hosts that AirMouse calls (DESIGN section 2):
+' Stand-in for two outside hosts that AirMouse calls:
 '  - the maker's web server (Globals.SERVER_APP_URL and SERVER_APP_URL_UPLOAD, path /app):
 '    managed remotes (CHECK_REMOTE_UPDATES), the update check (CHECK_UPDATE), push messages and
 '    pushed images (SEND_PUSH_MESSAGE, SEND_PUSH_IMAGE, GET_PUSH_IMAGE_UPLOAD_LINK,

@@ -1,5 +1,5 @@
-/* Stand-in for the Windows desktop behind AirMouse's user32, kernel32 and shell32 P/Invokes
- * (DESIGN section 2): only the entry points that AirMouse/src calls. Mono maps those DLL
+/* Stand-in for the Windows desktop behind AirMouse's user32, kernel32 and shell32 P/Invokes:
+ * only the entry points that AirMouse/src calls. Mono maps those DLL
  * names here with the <dllmap> entries of src/app.config.
  *
  * It keeps a cursor position and a ShowCursor count, appends one line per input or window call

@@ -1,4 +1,4 @@
-' Stand-in for iTunes and its COM type library iTunesLib (DESIGN section 2). This assembly is
+' Stand-in for iTunes and its COM type library iTunesLib. This assembly is
 ' named iTunes. Started ("mono iTunes.exe"), it is the player (stubs/StandInProcess/MediaPlayer.vb)
 ' on loopback port AIRMOUSE_ITUNES_PORT (default 48111), in a process named iTunes
 ' (NamedProcess), the name clsMediaInterface looks for. Referenced, it is the type library: only
