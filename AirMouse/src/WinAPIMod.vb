@@ -20,7 +20,7 @@ Public Module WinAPIMod
     ''' it is zero or more.
     ''' </summary>
     Public Declare Function ShowCursor Lib "user32" (ByVal bShow As Boolean) As Integer
-    Public Declare Function GetSystemParametersInfo Lib "user32" Alias "SystemParametersInfoA" (ByVal uAction As Integer, ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As Boolean
+    Public Declare Function SystemParametersInfo Lib "user32" Alias "SystemParametersInfoA" (ByVal uAction As Integer, ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As Boolean
     Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal Msg As IntPtr, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
     Public Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
     ' LPStr: a ByVal String in a Declare is otherwise passed as VBByRefStr, which Mono cannot pass as Nothing.

@@ -66,7 +66,7 @@ Public Class clsProcessMonitor
     Public Function IsWindow(ByVal hWnd As IntPtr) As Boolean
     End Function
 
-    Delegate Function MyDelegateCallBack(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
+    Delegate Function EnumWindowsCallback(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
     Private structure ProcessInfo
         Public ID As String
         Public fileName As String
@@ -95,13 +95,13 @@ Public Class clsProcessMonitor
         PROGRAM_MAX_TYPE = 5
     End Enum
 
-    Declare Function EnumWindows Lib "user32" (ByVal x As MyDelegateCallBack, ByVal y As Int32) As Integer
+    Declare Function EnumWindows Lib "user32" (ByVal lpEnumFunc As EnumWindowsCallback, ByVal lParam As Int32) As Integer
     Private Declare Auto Function GetClassName Lib "user32" Alias _
     "GetClassName" (ByVal hWnd As IntPtr, ByVal lpClassName As _
     System.Text.StringBuilder, _
     ByVal nMaxCount As Integer) As Integer
     Private Declare Auto Function GetWindowText Lib "user32" Alias _
-      "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As _
+      "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpString As _
         System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
     Public Delegate Function EnumWindowProcess(ByVal Handle As IntPtr, ByVal Parameter As IntPtr) As Boolean
     Private Declare Function GetParent Lib "user32.dll" Alias "GetParent" (ByVal hwnd As Integer) As Integer
@@ -163,7 +163,7 @@ Public Class clsProcessMonitor
     Dim clipboardString As String
     Dim clipboardImage As Image
     Dim clipboardImageSize As Size
-    Dim supressClipboardPoll As Boolean
+    Dim suppressClipboardPoll As Boolean
     Dim firstClipPoll As Boolean
 
     Private thumbCreator As New ThumbnailCreator
@@ -437,7 +437,7 @@ skip:
     Public Function getWindowList_OLD() As IntPtr()
         Dim windowHandles As New List(Of IntPtr)()
         Dim ThisTask As IntPtr = FindWindow(Nothing, Nothing)
-        ThisTask = GetWindow(ThisTask, 0)
+        ThisTask = GetWindow(ThisTask, GW_HWNDFIRST)
 
         Do While (ThisTask <> 0)
             Try
@@ -457,22 +457,22 @@ skip:
         Static edgeApplicationPath As String
         Dim appCnt As Long
         Dim processInfoList As New List(Of ProcessInfo)
-        Dim processInfoHash As New ArrayList
+        Dim windowInfoList As New ArrayList
         Dim processString As New StringBuilder
 
-        If getWindowList(processInfoHash) = False Then GoTo refreshDone
+        If getWindowList(windowInfoList) = False Then GoTo refreshDone
 
         forceRefresh = False
         If pendingForceRefresh Then forceRefresh = True
         pendingForceRefresh = False
         refreshActiveProcessList = False
-        prevFullProcessCnt = processInfoHash.Count()
+        prevFullProcessCnt = windowInfoList.Count()
 
         Dim ptr As Integer
         Dim procNm As String = ""
-        For ptr = 0 To processInfoHash.Count() - 1
+        For ptr = 0 To windowInfoList.Count() - 1
             procNm = ""
-            Dim processInfoAsStringDictionary As Dictionary(Of String, String) = TryCast(processInfoHash(ptr), Dictionary(Of String, String))
+            Dim processInfoAsStringDictionary As Dictionary(Of String, String) = TryCast(windowInfoList(ptr), Dictionary(Of String, String))
 
             If processInfoAsStringDictionary Is Nothing OrElse Not processInfoAsStringDictionary.ContainsKey("HWND") OrElse Not processInfoAsStringDictionary.ContainsKey("Title") Then
                 Continue For ' Skip if the structure is not expected
@@ -836,7 +836,7 @@ noChange:
                 Try
                     If Not theProcessList(ptr).MainModule Is Nothing Then
                         If theProcessList(ptr).MainModule.FileVersionInfo.FileDescription.ToLower <> "windows explorer" Then
-                            processHash.setValue(CInt(theProcessList(ptr).Id), 1)
+                            processHash.setValue(theProcessList(ptr).Id, 1)
                         End If
                     End If
                 Catch ex As Exception
@@ -948,7 +948,7 @@ noChange:
 
     Private Function getIconBitmapForWindow(ByVal windowHandle As IntPtr, ByVal iconSize As Integer) As Bitmap
         If windowHandle = IntPtr.Zero OrElse iconSize = 0 Then Return Nothing
-        Dim iconHandle As IntPtr = SendMessage(windowHandle, WM_GETICON, New IntPtr(1), IntPtr.Zero)
+        Dim iconHandle As IntPtr = SendMessage(windowHandle, WM_GETICON, New IntPtr(ICON_BIG), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
             iconHandle = SendMessage(windowHandle, WM_GETICON, New IntPtr(ICON_SMALL2), IntPtr.Zero)
         End If
@@ -1029,7 +1029,7 @@ noChange:
         If procList.Length > 0 Then
             For i = 0 To procList.Length - 1
                 If procList(i).MainWindowHandle <> 0 Then
-                    setWindowAction(procList(i).MainWindowHandle, 1)
+                    setWindowAction(procList(i).MainWindowHandle, programActionTypes.PROGRAM_SWITCH_TYPE)
                     result = True
                     pFound = True
                     Exit For
@@ -1091,7 +1091,7 @@ noChange:
         Dim index As Integer
 
         Dim ThisTask As IntPtr = FindWindow(Nothing, Nothing)
-        ThisTask = GetWindow(ThisTask, 0)
+        ThisTask = GetWindow(ThisTask, GW_HWNDFIRST)
         If programAction = programActionTypes.PROGRAM_HIDE_TYPE Or programAction = programActionTypes.PROGRAM_MAX_TYPE Or programAction = programActionTypes.PROGRAM_CLOSE_TYPE Then
             ' CHECK IF PID IS ACTIVE WINDOW
             ' BYPASS MULTI FIND CHECK IF THIS IS TRUE
@@ -1129,7 +1129,7 @@ noChange:
         Dim p1 As Process
         If pList.Count = 1 Or byPassMulti = True Then
             Try
-                p1 = Process.GetProcessById(CInt(PID))
+                p1 = Process.GetProcessById(PID)
                 If p1.MainModule IsNot Nothing Then
                     If PID = currentAppPID Then currentAppPID = -1
                     setWindowAction(p1.MainWindowHandle, programAction)
@@ -1196,10 +1196,10 @@ noChange:
         End Try
     End Sub
 
-    Public Function GetFileNameFromPath(path As String, Optional ignoreExtention As Boolean = False) As String
+    Public Function GetFileNameFromPath(path As String, Optional ignoreExtension As Boolean = False) As String
         Try
             Dim fileName As String = path.Substring(path.LastIndexOf("\") + 1)
-            If ignoreExtention Then
+            If ignoreExtension Then
                 Dim pos As Integer = fileName.LastIndexOf(".")
                 If pos > 1 Then
                     fileName = fileName.Substring(0, pos)
@@ -1218,7 +1218,7 @@ noChange:
         Try
             windowId = GetForegroundWindow()
             GetWindowThreadProcessId(windowId, activeId)
-            GetForegroundProcessID = CInt(activeId)
+            GetForegroundProcessID = activeId
         Catch ex As Exception
         End Try
     End Function
@@ -1372,7 +1372,7 @@ L0:
 L0:
         On Error GoTo L1
         If (Not (targetProcess.MainWindowTitle Is Nothing)) Then
-            description = targetProcess.MainWindowTitle.ToString
+            description = targetProcess.MainWindowTitle
             windowHandle = targetProcess.MainWindowHandle
             Return targetProcess.ProcessName
         End If
@@ -1386,8 +1386,7 @@ L1:
 
     Public Sub pollFrontApp(Optional forceRefresh As Boolean = False)
         Dim pid As Integer = 0
-        Dim g As String = ""
-        Dim i As String = ""
+        Dim appPath As String = ""
         pid = GetForegroundProcessID()
         Dim newApp As Boolean = False
         Dim processInfo As ProcessInfo
@@ -1404,8 +1403,7 @@ L1:
         End If
 
         If newApp Then
-            g = processInfo.fileDescription
-            i = processInfo.fileName
+            appPath = processInfo.fileName
             lastAppChange = processInfo.moduleName
             lastAppTitle = processInfo.processTitle
             lastAppDescription = processInfo.fileDescription
@@ -1414,7 +1412,7 @@ L1:
                 currentAppPID = CInt(Val(processInfo.ID))
                 currentAppHandle = processInfo.mainWindowHandle
 
-                RaiseEvent gotAppChange(CInt(processInfo.ID), processInfo.moduleName, processInfo.fileDescription, i, processInfo.mainWindowHandle)
+                RaiseEvent gotAppChange(CInt(processInfo.ID), processInfo.moduleName, processInfo.fileDescription, appPath, processInfo.mainWindowHandle)
             Else
                 currentAppPID = -1
                 currentAppHandle = IntPtr.Zero
@@ -1512,7 +1510,7 @@ L1:
 
     Public Function pollClipboard(Optional forceRefresh As Boolean = False) As Boolean
         Dim s As String, img As Image
-        If supressClipboardPoll Then Return False
+        If suppressClipboardPoll Then Return False
         s = "" : img = Nothing
         pollClipboard = False
         Dim adjustedString As String
@@ -1847,8 +1845,8 @@ sfiles:
         SyncLock windowListLock
             windowList.Clear()
             Try
-                Dim myCallBack As New MyDelegateCallBack(AddressOf EnumWindowProc)
-                EnumWindows(myCallBack, CType(0, Int32))
+                Dim myCallBack As New EnumWindowsCallback(AddressOf EnumWindowProc)
+                EnumWindows(myCallBack, 0)
                 getWindowList = True
             Catch ex As Exception
                 getWindowList = False
@@ -1861,23 +1859,22 @@ sfiles:
     End Function
 
     Private Function EnumWindowProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
-        Dim intLength As Int32
-        Dim titleClass As New System.Text.StringBuilder(255)
         Dim windowTitle As New System.Text.StringBuilder(255)
+        Dim className As New System.Text.StringBuilder(255)
         Try
-            GetClassName(hwnd, windowTitle, 255)
-            GetWindowText(hwnd, titleClass, 255)
-            If titleClass.Length >= 0 And windowTitle.ToString <> "CabinetWClass" Then
+            GetClassName(hwnd, className, 255)
+            GetWindowText(hwnd, windowTitle, 255)
+            If windowTitle.Length >= 0 And className.ToString <> "CabinetWClass" Then
 
                 If CInt(IsWindowVisible(hwnd)) <> 0 Then
 
                     If GetParent(hwnd) = False Then
-                        Dim bOwner As Boolean
-                        bOwner = GetWindow(hwnd, GW_OWNER) = 0
+                        Dim isUnowned As Boolean
+                        isUnowned = GetWindow(hwnd, GW_OWNER) = 0
                         Dim exStyle As Long = CLng(GetWindowLong(hwnd, GWL_EXSTYLE))
-                        If ((exStyle And WS_EX_TOOLWINDOW) = 0 And bOwner) Or (exStyle And WS_EX_APPWINDOW And Not bOwner) Then
+                        If ((exStyle And WS_EX_TOOLWINDOW) = 0 And isUnowned) Or (exStyle And WS_EX_APPWINDOW And Not isUnowned) Then
                             Dim wPair As New Dictionary(Of String, String)
-                            wPair.Add("Title", titleClass.ToString)
+                            wPair.Add("Title", windowTitle.ToString)
                             wPair.Add("HWND", hwnd.ToString)
                             windowList.Add(wPair)
 

@@ -35,10 +35,10 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub showApplicationNotification(title As String, key As String, img As Image)
+    Private Sub showApplicationNotification(title As String, message As String, img As Image)
         hideApplicationNotification()
         appNotification = New frmApplicationNotification
-        appNotification.setApplication(title, key, img)
+        appNotification.setApplication(title, message, img)
         appNotification.Show()
     End Sub
 

@@ -6,7 +6,7 @@ Partial Public Class frmMain
     Dim lastServicePublishTime As TimeSpan
     Dim currentHasConnections As Boolean
     Dim startScreenPos As System.Drawing.Point
-    Dim startDeviceX As Single, staryDeviceY As Single
+    Dim startDeviceX As Single, startDeviceY As Single
     Dim lastAction As TimeSpan
     Dim lastMouseAction As TimeSpan
     Dim scrolling As Boolean
@@ -19,7 +19,7 @@ Partial Public Class frmMain
     Dim currentStateObject As StateObject
     Dim IPCnt As Integer
     Dim slideNumber As Integer
-    Dim supressNextNotification As Boolean
+    Dim suppressNextNotification As Boolean
     Dim didPauseAsInterrupt As Boolean
     Dim pausedMedia As String
     Friend WithEvents closeNotificationTimer As System.Windows.Forms.Timer
@@ -141,7 +141,7 @@ Partial Public Class frmMain
         checkSpecialKeys = False
         If keyString = "VOLMUTE" Then
             Dim currentApp As String = getCurrentAppName()
-            Dim messageKey As String = ""
+            Dim messageText As String = ""
             Dim messageTitle As String = ""
             ' "ALT" marks a call starting and "ALT+CTRL" a call ending, compared exactly; any
             ' other flags leave the result False and show nothing.
@@ -158,7 +158,7 @@ Partial Public Class frmMain
                         didPause = True
                         pausedMedia = currentApp
                         messageTitle = "Incoming Call"
-                        messageKey = "Pausing Media"
+                        messageText = "Pausing Media"
                     End If
                 End If
                 ' Fallback for apps the media controller does not support or that are not playing.
@@ -167,7 +167,7 @@ Partial Public Class frmMain
                                              Me.Handle,
                                              New IntPtr(524288))
                     messageTitle = "Incoming Call"
-                    messageKey = "Muting Media"
+                    messageText = "Muting Media"
                 End If
                 checkSpecialKeys = True
             ElseIf flags = "ALT+CTRL" Then
@@ -177,7 +177,7 @@ Partial Public Class frmMain
                     If pausedMedia <> "" Then
                         MediaController.playMedia(pausedMedia)
                         messageTitle = "Call Ended"
-                        messageKey = "Resuming Playback"
+                        messageText = "Resuming Playback"
                     End If
                 Else
                     ' Same message and parameters as the incoming-call branch; this is the path
@@ -186,12 +186,12 @@ Partial Public Class frmMain
                                             Me.Handle,
                                             New IntPtr(524288))
                     messageTitle = "Call Ended"
-                    messageKey = "Unmuting Media"
+                    messageText = "Unmuting Media"
                 End If
                 checkSpecialKeys = True
             End If
-            If messageKey <> "" And messageTitle <> "" Then
-                showApplicationNotification(messageTitle, messageKey, My.Resources.IncomingCallIcon)
+            If messageText <> "" And messageTitle <> "" Then
+                showApplicationNotification(messageTitle, messageText, My.Resources.IncomingCallIcon)
                 ' The tick handler disables the timer, so the notification closes once after 4 s.
                 closeNotificationTimer.Interval = 4000
                 closeNotificationTimer.Enabled = True
@@ -226,10 +226,10 @@ Partial Public Class frmMain
         mainApplicationPollingTimer.Enabled = False
     End Sub
     Private Sub mainApplicationPollingTimer_Tick(sender As Object, e As EventArgs) Handles mainApplicationPollingTimer.Tick
-        Dim dtpNow As TimeSpan = System.DateTime.Now.TimeOfDay
-        Dim dtpElapsed As TimeSpan = dtpNow - lastMouseAction
+        Dim timeNow As TimeSpan = System.DateTime.Now.TimeOfDay
+        Dim elapsed As TimeSpan = timeNow - lastMouseAction
         'let's check to see if the mouse pointer is out of date, if it is in fake mode hide it
-        If dtpElapsed.TotalMilliseconds > 10000 Then
+        If elapsed.TotalMilliseconds > 10000 Then
             If emulateMousePointer Then
                 If frmPointer.Visible Then frmPointer.Hide()
                 restoreRealCursorForFakePointer()
@@ -242,12 +242,12 @@ Partial Public Class frmMain
             If currentHasConnections <> hasConnections() Then
                 didDisconnect()
             Else
-                dtpNow = System.DateTime.Now.TimeOfDay
-                dtpElapsed = dtpNow - lastServicePublishTime
+                timeNow = System.DateTime.Now.TimeOfDay
+                elapsed = timeNow - lastServicePublishTime
                 ' A span across midnight is negative: a day is added. 4 min 10 s republishes, 3 min
                 ' 59 s waits.
-                If dtpElapsed.Ticks < 0 Then dtpElapsed = dtpElapsed.Add(TimeSpan.FromDays(1))
-                If dtpElapsed.TotalMinutes > 3 Then
+                If elapsed.Ticks < 0 Then elapsed = elapsed.Add(TimeSpan.FromDays(1))
+                If elapsed.TotalMinutes > 3 Then
                     startPublish()
                 End If
             End If
@@ -263,11 +263,11 @@ Partial Public Class frmMain
 
         End If
 
-        dtpNow = System.DateTime.Now.TimeOfDay
-        dtpElapsed = dtpNow - lastAction
+        timeNow = System.DateTime.Now.TimeOfDay
+        elapsed = timeNow - lastAction
         ' lastAction holds Nothing (zero) when no refresh is pending; resetting it below makes the
         ' status revert only once, 2 s after the last action.
-        If dtpElapsed.TotalMilliseconds > 2000 And lastAction <> Nothing Then
+        If elapsed.TotalMilliseconds > 2000 And lastAction <> Nothing Then
             If hasConnections() Then
                 updateStatus("Connected", Color.Green)
             Else
@@ -414,7 +414,7 @@ Partial Public Class frmMain
 
         ' Suppression returns after the key map and current app fields are updated; only
         ' currentAppType and the messages to the phone are skipped.
-        If supressNextNotification = True Then
+        If suppressNextNotification = True Then
             Exit Sub
         Else
             currentAppType = appType
@@ -578,10 +578,8 @@ Partial Public Class frmMain
 
     Public Delegate Sub PassThroughDelegate(ByVal entry As String, ByVal data As String)
     Public Shared Sub passThrough(ByVal entry As String, ByVal data As String)
-        Dim DEBUGTOLOG As Boolean = True
     End Sub
     Public Sub debugLine(str As String)
-        Dim DEBUGTOLOG As Boolean = True
     End Sub
     Public Sub writeDebugLog(ByVal entry As String, Optional ByVal data As String = "")
         Dim myDelegate As New PassThroughDelegate(AddressOf passThrough)
@@ -591,7 +589,7 @@ Partial Public Class frmMain
     Private Sub initMove(startX As Single, startY As Single)
         startScreenPos = System.Windows.Forms.Cursor.Position
         startDeviceX = startX
-        staryDeviceY = startY
+        startDeviceY = startY
     End Sub
     Private Sub globalMove()
 

@@ -36,7 +36,7 @@ Partial Public Class frmMain
         Try
             Dim _value As Integer
             ' A non-zero value means active; any exception leaves the result False.
-            WinAPIMod.GetSystemParametersInfo(114, 0, _value, 0)
+            WinAPIMod.SystemParametersInfo(114, 0, _value, 0)
             bolScreenSaverActive = Not (_value = 0)
         Catch ex As Exception
         End Try
@@ -67,11 +67,11 @@ Partial Public Class frmMain
             ' Up to six foreground checks, 500 ms apart, so about 3 seconds; if focus never
             ' arrives, nothing is copied or sent.
             For i As Integer = 0 To 5
-                Dim processAppName As String = ""
-                Dim processAppDesc As String = ""
+                Dim processAppDescription As String = ""
+                Dim processAppPath As String = ""
                 Dim processAppHandle As Integer
 
-                applicationManager.GetForegroundProcessName(processAppName, processAppDesc, processAppHandle)
+                applicationManager.GetForegroundProcessName(processAppDescription, processAppPath, processAppHandle)
                 If processAppHandle = prevAppHandle Then
                     success = True
                     Exit For
@@ -126,17 +126,17 @@ Partial Public Class frmMain
     ''' Captures the primary screen's working area, starting at screen origin (0,0).
     ''' </summary>
     Private Sub mnuScreenshot_Click(sender As Object, e As EventArgs) Handles mnuScreenshot.Click
-        Dim Height = My.Computer.Screen.WorkingArea.Height
-        Dim Width = My.Computer.Screen.WorkingArea.Width
-        Dim gBit = New Bitmap(Width, Height, Imaging.PixelFormat.Format64bppArgb)
+        Dim screenHeight = My.Computer.Screen.WorkingArea.Height
+        Dim screenWidth = My.Computer.Screen.WorkingArea.Width
+        Dim gBit = New Bitmap(screenWidth, screenHeight, Imaging.PixelFormat.Format64bppArgb)
         Dim BitG = Graphics.FromImage(gBit)
-        BitG.CopyFromScreen(0, 0, 0, 0, New Size(Width, Height))
+        BitG.CopyFromScreen(0, 0, 0, 0, New Size(screenWidth, screenHeight))
 
         With frmCapture
             .lblFill.BackColor = Color.FromArgb(150, Color.Silver)
             .lblFill.Visible = False
             .Location = New Point(0, 0)
-            .Size = New Size(Width, Height)
+            .Size = New Size(screenWidth, screenHeight)
             .TopMost = True
             .ShowDialog()
             ' Both width and height must be non-zero; a click or a straight-line drag sends
@@ -215,31 +215,27 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub pushImageToDevice22(pushImage As Image)
+    Private Sub pushImageToDeviceThroughUploadLink(pushImage As Image)
 
-        Dim ramdomFileName = Guid.NewGuid.ToString()
+        Dim uploadFileName = Guid.NewGuid.ToString()
 
-        Dim resultDic As StringStringDictionary = HTTPSendWithJSONResponse(SERVER_APP_URL, "MOD=GET_PUSH_IMAGE_UPLOAD_LINK&FILENAME=" + ramdomFileName, HTTPMethod.HTTP_POST, "")
+        Dim resultDic As StringStringDictionary = HTTPSendWithJSONResponse(SERVER_APP_URL, "MOD=GET_PUSH_IMAGE_UPLOAD_LINK&FILENAME=" + uploadFileName, HTTPMethod.HTTP_POST, "")
         If resultDic.containsKey("Success") Then
             If resultDic.item("Success") = "1" Then
                 If resultDic.containsKey("Link") Then
                     Dim imageUploadLink = resultDic.item("Link")
 
-                    Dim mdata As Byte() = getImageJpgData(pushImage)
+                    Dim imageData As Byte() = getImageJpgData(pushImage)
 
-                    Dim success As Boolean = False
-
-                    Dim uploadClient As WebClient
-
-                    Dim requestReader As HttpWebRequest =
+                    Dim uploadRequest As HttpWebRequest =
                         DirectCast(WebRequest.Create(imageUploadLink), HttpWebRequest)
-                    requestReader.Method = "POST"
-                    requestReader.ContentLength = mdata.Length
-                    requestReader.ContentType = "application/x-www-form-urlencoded"
-                    Dim sendStream As Stream = requestReader.GetRequestStream()
-                    sendStream.Write(mdata, 0, mdata.Length)
+                    uploadRequest.Method = "POST"
+                    uploadRequest.ContentLength = imageData.Length
+                    uploadRequest.ContentType = "application/x-www-form-urlencoded"
+                    Dim sendStream As Stream = uploadRequest.GetRequestStream()
+                    sendStream.Write(imageData, 0, imageData.Length)
                     sendStream.Close()
-                    Dim resp As WebResponse = requestReader.GetResponse()
+                    Dim resp As WebResponse = uploadRequest.GetResponse()
                     Console.WriteLine(DirectCast(resp, HttpWebResponse).StatusDescription)
                     sendStream = resp.GetResponseStream()
                     Dim sr As New StreamReader(sendStream)
@@ -248,8 +244,6 @@ Partial Public Class frmMain
                     sr.Close()
                     sendStream.Close()
                     resp.Close()
-
-                    Dim sasa = ""
 
                 End If
             End If
@@ -408,9 +402,9 @@ Partial Public Class frmMain
         If applicationManager Is Nothing Then Exit Sub
 
         Dim appHandleDesc = ""
-        Dim appHandleTitle = ""
+        Dim appHandlePath = ""
         Dim appHandle As Integer
-        Dim processName = applicationManager.GetForegroundProcessName(appHandleDesc, appHandleTitle, appHandle)
+        Dim processName = applicationManager.GetForegroundProcessName(appHandleDesc, appHandlePath, appHandle)
         Dim processId = applicationManager.GetForegroundProcessID()
 
         If LCase(processName) <> "mobile mouse" And LCase(processName) <> "explorer" Then

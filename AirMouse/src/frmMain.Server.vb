@@ -392,10 +392,10 @@ Partial Public Class frmMain
 
         Thread.Sleep(3000)
 
-        Dim cx As Integer = 0
+        Dim restartAttempts As Integer = 0
         While Not startServer()
-            cx = cx + 1
-            If cx > 15 Then
+            restartAttempts = restartAttempts + 1
+            If restartAttempts > 15 Then
                 debugMsgBox("Couldn't restart server")
                 Return
             End If
@@ -555,8 +555,6 @@ Partial Public Class frmMain
     ' End UDP stuff
     Private Sub showConnectionError(myError As String)
 
-        Dim theConfirm As Boolean = False
-
         Console.WriteLine(myError)
     End Sub
 
@@ -669,19 +667,19 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub connectRequestForPassword(pass As String, proVersion As Long)
+    Private Sub connectRequestForPassword(pass As String, protocolVersion As Long)
 
         Dim errMsg As String = ""
-        Dim needsProUpdate As Boolean = False
+        Dim needsServerUpdate As Boolean = False
         mediaPollingEnabled = True
         Dim isValidPass As Boolean = False
         presentationModeEnabled = False
 
 
-        If proVersion > PROTOCOL_VERSION Then
+        If protocolVersion > PROTOCOL_VERSION Then
             errMsg = "Please update the server and try connecting again"
-            needsProUpdate = True
-        ElseIf proVersion < MIN_PROTOCOL_VERSION Then
+            needsServerUpdate = True
+        ElseIf protocolVersion < MIN_PROTOCOL_VERSION Then
             errMsg = "The server is running a newer version than the app. Please update the app in the app store."
         Else
 
@@ -726,7 +724,7 @@ Partial Public Class frmMain
 
         End If
 
-        If needsProUpdate = True Then
+        If needsServerUpdate = True Then
             restoreWindow()
             MsgBox("The app is running a newer version than the server, please update the server software now")
             checkForUpdate()

@@ -64,7 +64,7 @@ Partial Public Class frmMain
             Application.[Exit]()
             Exit Sub
         End If
-        WinAPIMod.SetErrorMode(CType(&H8001, WinAPIMod.ErrorModes))
+        WinAPIMod.SetErrorMode(WinAPIMod.ErrorModes.SEM_FAILCRITICALERRORS Or WinAPIMod.ErrorModes.SEM_NOOPENFILEERRORBOX)
         applicationManager = New clsProcessMonitor(Me)
         ' With no ProgramKeys saved, the defaults are reloaded before settings are read.
         If getSettingsForKey("ProgramKeys").Count = 0 Then
