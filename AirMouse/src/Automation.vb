@@ -73,8 +73,8 @@ Module Automation
         ' Looks only at direct children, not deeper descendants.
         Return edgeWindow.FindFirst(TreeScope.Children, New AndCondition({New PropertyCondition(AutomationElement.ControlTypeProperty, ControlType.Window), New PropertyCondition(AutomationElement.NameProperty, "Microsoft Edge")}))
     End Function
-    Public Function GetChromeCommandsWindow(edgeWindow As AutomationElement) As AutomationElement
-        Return edgeWindow.FindFirst(TreeScope.Children, New AndCondition({New PropertyCondition(AutomationElement.ControlTypeProperty, ControlType.Pane), New PropertyCondition(AutomationElement.NameProperty, "Google Chrome")}))
+    Public Function GetChromeCommandsWindow(chromeWindow As AutomationElement) As AutomationElement
+        Return chromeWindow.FindFirst(TreeScope.Children, New AndCondition({New PropertyCondition(AutomationElement.ControlTypeProperty, ControlType.Pane), New PropertyCondition(AutomationElement.NameProperty, "Google Chrome")}))
     End Function
     Public Function GetEdgeUrl(edgeCommandsWindow As AutomationElement) As String
         Try
@@ -86,10 +86,10 @@ Module Automation
         End Try
         Return ""
     End Function
-    Public Function GetChromeUrl(edgeCommandsWindow As AutomationElement) As String
+    Public Function GetChromeUrl(chromeCommandsWindow As AutomationElement) As String
         Try
             ' Matches this exact name among direct children only.
-            Dim chromeUrlElement As AutomationElement = edgeCommandsWindow.FindFirst(TreeScope.Children, New PropertyCondition(AutomationElement.NameProperty, "Address and search"))
+            Dim chromeUrlElement As AutomationElement = chromeCommandsWindow.FindFirst(TreeScope.Children, New PropertyCondition(AutomationElement.NameProperty, "Address and search"))
             Return CType(chromeUrlElement.GetCurrentPattern(TextPattern.Pattern), TextPattern).DocumentRange.GetText(Integer.MaxValue)
         Catch ex As Exception
         End Try

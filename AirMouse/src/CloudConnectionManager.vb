@@ -27,7 +27,7 @@ Public Class CloudConnectionManager
     Public Sub New(form As frmMain)
         owner = form
         storage = New CloudStorage()
-        client = New CloudGatewayClient(CStr(CLOUD_GATEWAY_BASE_URL))
+        client = New CloudGatewayClient(CLOUD_GATEWAY_BASE_URL)
         signInManager = New AppleDesktopSignInManager(client)
         ' This runs before the WebRTC and web-remote servers are created, so they are built on
         ' storage that no longer holds the legacy identity.

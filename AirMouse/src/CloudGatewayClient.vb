@@ -11,7 +11,7 @@ Public Class CloudGatewayClient
     Public Sub New(Optional gatewayBaseUrl As String = "")
         ' VB string equality treats Nothing as "", so passing Nothing also falls back to the
         ' configured base URL.
-        If gatewayBaseUrl = "" Then gatewayBaseUrl = CStr(CLOUD_GATEWAY_BASE_URL)
+        If gatewayBaseUrl = "" Then gatewayBaseUrl = CLOUD_GATEWAY_BASE_URL
         ' A trailing slash is trimmed because every request path begins with "/". Without this,
         ' concatenation would produce "//".
         baseUrl = gatewayBaseUrl.TrimEnd("/"c)

@@ -652,7 +652,7 @@ Public Class CloudWebRTCServer
             Dim chunkId = Guid.NewGuid().ToString("N")
             ' For example, 40000 bytes gives ceil(40000 / 15000) = 3 chunks. They start at offsets
             ' 0, 15000 and 30000, with sizes 15000, 15000 and 10000.
-            Dim totalChunks = CInt(Math.Ceiling(bytes.Length / CDbl(MaxDataChannelBytes)))
+            Dim totalChunks = CInt(Math.Ceiling(bytes.Length / MaxDataChannelBytes))
             Dim binaryFlag = If(kind = "binary", "1", "0")
             DebugLog("send chunked " & kind & " request=" & requestId & " chunks=" & totalChunks.ToString() & " bytes=" & bytes.Length.ToString())
             For i = 0 To totalChunks - 1

@@ -413,11 +413,8 @@ Public Class clsMediaInterface
 
     Public Sub pollItunes()
 
-        Dim sw As New Stopwatch
-        sw.Start()
-
-        Dim haveSentTrackUpdate As Boolean
-        Dim haveSentAlbumUpdate As Boolean
+        Dim needsTrackUpdate As Boolean
+        Dim needsAlbumUpdate As Boolean
 
         If iTunesApp() IsNot Nothing Then
 
@@ -440,7 +437,7 @@ Public Class clsMediaInterface
                         trackNumber = iTunesApp().CurrentTrack.TrackNumber
                         trackDuration = iTunesApp().CurrentTrack.Duration
                         trackPosition = iTunesApp().PlayerPosition
-                        haveSentTrackUpdate = True
+                        needsTrackUpdate = True
                     End If
 
                 Catch ex As Exception
@@ -451,7 +448,7 @@ Public Class clsMediaInterface
                         trackNumber = iTunesApp().CurrentTrack.TrackNumber
                         trackDuration = iTunesApp().CurrentTrack.Duration
                         trackPosition = iTunesApp().PlayerPosition
-                        haveSentTrackUpdate = True
+                        needsTrackUpdate = True
                     Catch
                     End Try
 
@@ -514,7 +511,7 @@ Public Class clsMediaInterface
 
                         End If
 
-                        haveSentAlbumUpdate = True
+                        needsAlbumUpdate = True
 
                     End If
                 Catch ex As Exception
@@ -525,25 +522,23 @@ Public Class clsMediaInterface
                 disposeiTunesObject()
 
 
-                If haveSentAlbumUpdate Then
+                If needsAlbumUpdate Then
 
                     sendMediaAlbumUpdate("iTunes")
 
                 End If
 
-                If haveSentTrackUpdate Then
+                If needsTrackUpdate Then
 
                     sendMediaTrackUpdate()
 
                 End If
 
-                If haveSentAlbumUpdate Or haveSentTrackUpdate Then
+                If needsAlbumUpdate Or needsTrackUpdate Then
                     ' Resets the timestamp to Date.MinValue, so forceTrackUpdate and
                     ' hasPauseTimedOut report True until playback sets it again.
                     lastActiveMediaUpdateTime = Nothing
                 End If
-
-                sw.Stop()
 
             End If
 

@@ -88,8 +88,7 @@ Public Class frmHotKeys
         ' Entries are looked up by the lower-cased tag. If the tag is missing, the text boxes stay
         ' blank, keyVar keeps its current value, and the function returns False.
         If mySettings.ContainsKey(tag.ToLower) Then
-            Dim myHash As New HashMap
-            myHash = mySettings(tag.ToLower)
+            Dim myHash As HashMap = mySettings(tag.ToLower)
 
             If txtBoxName IsNot Nothing Then txtBoxName.Text = myHash("Name")
             ' An entry holds both strings, and isProgram decides which one is live. The other one
@@ -101,10 +100,10 @@ Public Class frmHotKeys
             Else
                 keyVar = myHash("KeyString")
                 Dim keyString As String = myHash("KeyString")
-                Dim foo As String = ""
+                Dim scriptCode As String = ""
                 ' Script key data is shown only as SCRIPT_DISPLAY_TAG. keyVar still receives the
                 ' raw string, so saving without editing keeps the script intact.
-                If stringIsCode(keyString, foo) Then txtBox.Text = SCRIPT_DISPLAY_TAG Else txtBox.Text = myHash("KeyString")
+                If stringIsCode(keyString, scriptCode) Then txtBox.Text = SCRIPT_DISPLAY_TAG Else txtBox.Text = myHash("KeyString")
                 Return False
             End If
         End If
@@ -224,7 +223,6 @@ Public Class frmHotKeys
         ' Option to completely create a new keyhandler when the user clicks select new KeyStates
 
 
-        Dim txtValue As String = ""
         Dim didSet As Boolean = False
         ' Existing data is passed in only when it is key data. A program path is not handed to the
         ' key dialog as key data.

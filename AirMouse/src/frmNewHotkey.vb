@@ -19,13 +19,13 @@ Public Class frmNewHotkey
     Public Sub setHotkeyData(ByVal data As String)
         If data Is Nothing Then Return
 
-        Dim js As String = ""
+        Dim scriptCode As String = ""
 
         ' Script data fills only the code box; otherwise the string is read as modifiers joined by
         ' "+" with the key last, e.g. "Control+Alt+F4" checks Ctrl and Alt and sets the key to F4.
-        If Utils.stringIsCode(data, js) Then
+        If Utils.stringIsCode(data, scriptCode) Then
             radioScript.Checked = True
-            txtCode.Text = js
+            txtCode.Text = scriptCode
         Else
             ' Boxes are only ever checked here, never cleared, so this expects a fresh form.
             radioKeyboard.Checked = True
@@ -106,15 +106,10 @@ Public Class frmNewHotkey
     End Sub
 
     Private Sub saveHotKey()
-        Dim keyString As String
-        keyString = hotkeyIndex.ToString
     End Sub
 
     Public Sub setHotkeyIndex(ByVal index As Integer)
         hotkeyIndex = index
-
-        Dim keyString As String
-        keyString = hotkeyIndex.ToString
     End Sub
 
     ''' <summary>
