@@ -250,14 +250,10 @@ Public Class clsProcessMonitor
         isBuildingApplicationList = True
         Dim appCnt As Integer = 0
         Dim appName As String
-        Dim windowHandles() As IntPtr
-        Dim i, count, ptr As Integer
+        Dim ptr As Integer
         Dim p As ProcessInfo
-        Dim processInfoList As HashMap
         Dim processInfoListToSend As New List(Of HashMap)
         Dim processInfoHash As HashMap
-        Dim shortcutSourcePath As String
-        Dim randomID As String
         Dim processID As String
         Dim fExists As Boolean
         Dim appKey As String
@@ -781,7 +777,7 @@ noChange:
         Dim theProcessList() As Process = Process.GetProcesses()
         Dim theProcessInfoList = New List(Of Process)()
 
-        Dim i, count, ptr As Integer
+        Dim ptr As Integer
         Dim currentProcess As Process
         Dim procNm As String = ""
         For ptr = 0 To theProcessList.Length - 1
@@ -825,7 +821,7 @@ noChange:
         Dim processHash As New HashMap
 
         Dim theProcessList() As Process
-        Dim i, count, ptr As Integer
+        Dim ptr As Integer
         Try
             theProcessList = Process.GetProcesses()
         Catch ex As Exception
@@ -851,7 +847,7 @@ noChange:
         If appList Is Nothing Then Return
         Dim cmdstring As StringBuilder
         Dim b As HashMap
-        Dim i, cnt As Integer
+        Dim i As Integer
         cmdstring = New StringBuilder
         For i = 0 To appList.Count - 1
             b = appList.Item(i)
@@ -869,7 +865,7 @@ noChange:
         If appList Is Nothing Then Return
         Dim cmdstring As StringBuilder
         Dim b As HashMap
-        Dim i, cnt As Integer
+        Dim i As Integer
         cmdstring = New StringBuilder
         For i = 0 To appList.Count - 1
             b = appList.Item(i)
@@ -1580,14 +1576,6 @@ L1:
     End Function
 
     Public Sub updateClipboard(clipData As String)
-        Dim commandBlocks() As String
-        Dim cIdx As Integer
-        Dim cmdParam() As String
-        Dim image As Image
-        Dim byteData As Byte()
-        Dim ms As IO.MemoryStream
-        Dim result As Boolean
-        Dim localPoll As Boolean
     End Sub
     Public Sub ignoreClipboardText(ByVal text As String)
         clipboardString = text
@@ -1678,7 +1666,6 @@ L1:
         Dim dirName As String
         Dim pathName As String
         Dim ofs As IO.FileInfo
-        Dim dFileName As String
         If foundDirs Is Nothing = False Then
             For Each s As IO.DirectoryInfo In foundDirs
                 If (s.Attributes And IO.FileAttributes.Hidden) = IO.FileAttributes.Hidden = False And

@@ -707,7 +707,7 @@ Partial Public Class frmMain
             clientConnectedOnType = lastMessageReceivedOnType
 
             allowClientControl = True
-            sendDataToClient("CONNECTED" & EORChar & "YES" & EORChar & "WIN" & EORChar & System.Environment.MachineName.ToString() & EORChar & "Welcome" & EORChar & MACAddress & EORChar & PROTOCOL_VERSION)
+            sendDataToClient("CONNECTED" & EORChar & "YES" & EORChar & "WIN" & EORChar & System.Environment.MachineName & EORChar & "Welcome" & EORChar & MACAddress & EORChar & PROTOCOL_VERSION)
             allowedIPs.setValue(clientIP, "1", True)
 
 
@@ -720,7 +720,7 @@ Partial Public Class frmMain
         Else
 
             allowClientControl = False
-            sendDataToClient("CONNECTED" & EORChar & "NO" & EORChar & "WIN" & EORChar & System.Environment.MachineName.ToString() & EORChar & errMsg & EORChar & MACAddress & EORChar & PROTOCOL_VERSION)
+            sendDataToClient("CONNECTED" & EORChar & "NO" & EORChar & "WIN" & EORChar & System.Environment.MachineName & EORChar & errMsg & EORChar & MACAddress & EORChar & PROTOCOL_VERSION)
 
         End If
 

@@ -108,18 +108,18 @@ Module net
     Private Function parseResponse(Response As String) As HashMap
         debugPrint(Response)
 
-        Dim linesCSV() As String = Split(Replace(Response, vbCr, ""), vbLf)
+        Dim lines() As String = Split(Replace(Response, vbCr, ""), vbLf)
 
         Dim result As New HashMap
         Dim i As Integer
 
-        For i = 0 To UBound(linesCSV)
-            If Trim(linesCSV(i)) <> "" Then
+        For i = 0 To UBound(lines)
+            If Trim(lines(i)) <> "" Then
                 ' Only lines with exactly one "=" are kept. For example, "a=b=c" is skipped. Keys
                 ' and values are not trimmed.
-                Dim linesValue() As String = Split(linesCSV(i), "=", -1)
-                If UBound(linesValue) = 1 Then
-                    result.setValue(linesValue(0), linesValue(1), True)
+                Dim pair() As String = Split(lines(i), "=", -1)
+                If UBound(pair) = 1 Then
+                    result.setValue(pair(0), pair(1), True)
                 End If
             End If
         Next
