@@ -13,7 +13,7 @@ Module SettingsMod
         Dim settings As New HashMap
         Try
             If My.Settings.Item(key) IsNot Nothing Then
-                settings = deserializeToHashtable((CType(My.Settings.Item(key), String)))
+                settings = deserializeToHashtable(CType(My.Settings.Item(key), String))
             End If
         Catch ex As Exception
 

@@ -693,8 +693,7 @@ Public Class clsMediaInterface
     Private Function createSpotifyObject() As SpotifyLocalAPIClass
 
         Try
-            Dim spObject As New SpotifyAPI.SpotifyLocalAPI.SpotifyLocalAPIClass
-            Return spObject
+            Return New SpotifyAPI.SpotifyLocalAPI.SpotifyLocalAPIClass
         Catch ex As Exception
             MsgBox("Problem with Spotify" & vbCrLf & ex.Message)
         End Try

@@ -1016,8 +1016,6 @@ noChange:
         Dim strAppName As String
         Dim procList() As Process
         path = getFullPath(path)
-        strAppName = GetFileNameFromPath(path)
-        Dim procIdx As Integer = 0
         Dim pFound As Boolean = False
         strAppName = GetFileNameFromPath(path, True)
         Dim i As Integer
@@ -1067,8 +1065,7 @@ noChange:
             Try
                 windowId = GetForegroundWindow()
                 GetWindowThreadProcessId(windowId, foregroundId)
-                Dim intProcId As Integer = foregroundId
-                Dim p As Process = Process.GetProcessById(intProcId)
+                Dim p As Process = Process.GetProcessById(foregroundId)
                 If p.MainModule IsNot Nothing Then
                     setWindowAction(p.MainWindowHandle, programAction)
                 End If
@@ -1182,8 +1179,6 @@ noChange:
 
     Public Sub showDesktop()
         Try
-            Dim path As String
-            path = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Microsoft\Internet Explorer\Quick Launch\Show Desktop.lnk"
             Dim sh
             sh = CreateObject("Shell.Application")
             sh.MinimizeAll()
@@ -1651,9 +1646,7 @@ L1:
             GoTo sfiles
         End If
 
-        Dim hash As String = ""
-        Dim myPath As String = ""
-        myPath = dirPath
+        Dim myPath As String = dirPath
         If dirPath.Substring(dirPath.Length - 1, 1) = ":" Then
             myPath = myPath + "\"
         End If
@@ -1672,7 +1665,6 @@ L1:
                     (s.Attributes And IO.FileAttributes.System) = IO.FileAttributes.System = False Then
                     pathName = s.FullName
                     If pathName.Length > 0 Then
-                        Dim dirCnt As String = "0"
                         dirName = s.Name
                         fileItemsObject.Name = dirName
                         fileItemsObject.Path = pathName
@@ -1687,20 +1679,16 @@ L1:
 
             Next
             Dim foundFiles() As System.IO.FileInfo
-            Dim fileCnt As Long
             Try
                 foundFiles = dirInfo.GetFiles("*", IO.SearchOption.TopDirectoryOnly)
-                fileCnt = foundFiles.Length
             Catch ex As Exception
                 foundFiles = Nothing
-                fileCnt = 0
             End Try
 
             If foundFiles Is Nothing = False Then
 
                 Dim skipFile As Boolean
 
-                Dim nameToCompare As String
 
                 For Each ofs In foundFiles
                     skipFile = False
@@ -1716,10 +1704,8 @@ L1:
                     End If
                     If skipFile = False Then
                         pathName = ofs.FullName
-                        nameToCompare = pathName.ToLower
                         If pathName.Length > 0 Then
                             Dim dName As String = ofs.Name
-                            Dim dExt As Boolean = False
                             Dim fileOrApp As String = "FILE"
                             If ofs.Extension = ".exe" Or ofs.Extension = ".lnk" Then
                                 fileOrApp = "APPLICATION"
