@@ -7,8 +7,8 @@ Module ImageMod
     Public Sub setJPEGDataFromImage(theImage As Bitmap, ByRef data As Byte())
 
 
-        ' Theem encode default is ImageCodecInfo as Bitamp.Save a jpeg encoding file
-        ' then defines EncoderParameters accordingly...
+        ' Finds the JPEG encoder's ImageCodecInfo for Bitmap.Save, then defines its
+        ' EncoderParameters.
         Dim jpegEncoder As ImageCodecInfo = Nothing
         Dim codecs As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
         For Each codec In codecs

@@ -55,7 +55,7 @@ Module SettingsMod
 
 
 
-        Dim settings As New HashMap   'This will store all program settings, each program will take a hastable
+        Dim settings As New HashMap   'This will store all program settings, each program will take a Hashtable
 
         ' The XML declaration node has no children, so only the root element is walked.
         For Each xNode As XmlNode In xDoc.ChildNodes

@@ -120,23 +120,23 @@ Public Class frmHotKeys
         storeSettingsForTag("HK3", HK3Data, txtHotkeyName3.Text, key3isProgram)
         storeSettingsForTag("HK4", HK4Data, txtHotkeyName4.Text, key4isProgram)
 
-        'Guesture 1
+        'Gesture 1
         storeSettingsForTag("FOURFINGERSWIPELEFT", G1Data, "Guesture 1", g1isProgram)
-        'Guesture 2
+        'Gesture 2
         storeSettingsForTag("FOURFINGERSWIPERIGHT", G2Data, "Guesture 2", g2isProgram)
-        'Guesture 3
+        'Gesture 3
         storeSettingsForTag("FOURFINGERSWIPEUP", G3Data, "Guesture 3", g3isProgram)
-        'Guesture 4
+        'Gesture 4
         storeSettingsForTag("FOURFINGERSWIPEDOWN", G4Data, "Guesture 4", g4isProgram)
-        'Guesture 5
+        'Gesture 5
         storeSettingsForTag("FOURFINGERPINCH", G5Data, "Guesture 5", g5isProgram)
-        'Guesture 6
+        'Gesture 6
         storeSettingsForTag("FOURFINGERSPREAD", G6Data, "Guesture 6", g6isProgram)
-        'Guesture 7
+        'Gesture 7
         storeSettingsForTag("THREEFINGERSINGLETAP", G7Data, "Guesture 7", g7isProgram)
-        'Guesture 8
+        'Gesture 8
         storeSettingsForTag("TWOFINGERDOUBLETAP", G8Data, "Guesture 8", g8isProgram)
-        'Guesture 9
+        'Gesture 9
         storeSettingsForTag("THREEFINGERDOUBLETAP", G9Data, "Guesture 9", g9isProgram)
 
         ' The name is the displayed key text, so an empty text box means nothing is stored for
