@@ -41,7 +41,7 @@ Partial Public Class frmMain
             End If
             If sendPresentationKeyForCommand(keyString, keyParam, keyParam2) Then
             ElseIf currentAppKeySettings IsNot Nothing Then
-                If isFixedKey(keyString) Then
+                If sendFixedKey(keyString) Then
                 ElseIf currentAppKeySettings.ContainsKey(keyString) Then
                     processKeyString(currentAppKeySettings(keyString))
                     sendProgramKey = True
@@ -60,7 +60,7 @@ Partial Public Class frmMain
             KeyboardController.sendFromattedKeys(keyString)
         End If
     End Sub
-    Private Function isFixedKey(keyString As String) As Boolean
+    Private Function sendFixedKey(keyString As String) As Boolean
         ' Requires the key map to have a TYPE entry; only web apps get this handling.
         If currentAppKeySettings("TYPE") = "WEB" Then
             If keyString = "BROWSERNEWTAB" Then
@@ -72,7 +72,7 @@ Partial Public Class frmMain
                     postMouseEvent(2, "ctrl")
                     postMouseEvent(4, "ctrl")
                 End If
-                isFixedKey = True
+                sendFixedKey = True
             ElseIf keyString = "BROWSERNEWWINDOW" Then
                 If WinAPIMod.getCursorType() <> Cursors.Hand Then
                     sendKey(0, "n", "CTRL")
@@ -80,7 +80,7 @@ Partial Public Class frmMain
                     postMouseEvent(2, "shift")
                     postMouseEvent(4, "shift")
                 End If
-                isFixedKey = True
+                sendFixedKey = True
             End If
         End If
     End Function
